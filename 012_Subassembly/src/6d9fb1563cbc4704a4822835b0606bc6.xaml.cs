@@ -1,0 +1,149 @@
+using System;
+using System.IO;
+using System.Linq;
+using System.Reflection;
+using System.CodeDom.Compiler;
+using System.Windows.Forms;
+
+using Microsoft.CSharp;
+
+namespace Subassembly
+{	
+	internal class SYSATIX_CarriagewayV2
+	{
+		private static object _subassemblyProxy = null;
+		private static MethodInfo _DrawMethod = null;
+		private static MethodInfo _GetLogicalNamesMethod = null;
+		private static MethodInfo _GetInputParametersMethod = null;
+		private static MethodInfo _GetOutputParametersMethod = null;
+		
+		static SYSATIX_CarriagewayV2()
+		{
+			// The proxy sits next to this assembly, but the template is looked up beside the host
+			// executable.
+			string directoryOfThisAssembly = Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location);
+			string proxyFilePath = Path.Combine(directoryOfThisAssembly, "6d9fb1563cbc4704a4822835b0606bc6" + "_Proxy.dll");
+			
+			string destPath = Path.GetDirectoryName(Application.ExecutablePath);
+			string templateFilePath = Path.Combine(destPath, "ProxyDllTemplate.tpl");
+			
+			bool needToCompile = false;
+			
+			if(!File.Exists(proxyFilePath))
+				needToCompile = true;
+			else
+			{
+				if(File.Exists(templateFilePath))
+				{
+					DateTime LastdllTime = File.GetLastWriteTime(proxyFilePath);
+					DateTime LasttemplateFileModifyTime = File.GetLastWriteTime(templateFilePath);
+					
+					// Rebuild only when the template was written after the proxy; equal timestamps
+					// keep the existing proxy.
+					if(LastdllTime < LasttemplateFileModifyTime)
+						needToCompile = true;
+				}
+				else
+				{
+					// Proxy exists but the template is gone: nothing can be rebuilt, so
+					// initialization stops here and every proxy field stays null.
+					return;
+				}					
+			}
+			
+			if(needToCompile)
+			{
+				// Load the file as a single string.
+				string tplString = File.ReadAllText(templateFilePath);
+				
+				// Replace the placehold in the template file
+				string sourceCodes = tplString.Replace("%SubassemblyClassName_Proxy%", "SYSATIX_CarriagewayV2");
+				sourceCodes = sourceCodes.Replace("%XamlFileName_Proxy%", "6d9fb1563cbc4704a4822835b0606bc6");
+				sourceCodes = sourceCodes.Replace("%Version_Proxy%", "13.2.1758.0");
+				
+				string systemWinformDllName = "System.Windows.Forms.dll";
+				string microsoftCsharpDllName = "Microsoft.CSharp.dll";
+				string systemDllName = "System.dll";
+
+				// Compile code
+				string[] assembliesReferenced = new string[] { systemWinformDllName, microsoftCsharpDllName, systemDllName };
+				
+				// The old proxy is deleted before compiling, so a failed compile leaves no proxy
+				// and the next load compiles again.
+				if(File.Exists(proxyFilePath))
+					File.Delete(proxyFilePath);
+
+				CompileCodes(sourceCodes, assembliesReferenced, proxyFilePath);
+			}
+			
+			// Initialize the proxy methods
+			InitializeMethods(proxyFilePath);
+		}
+
+		private static void InitializeMethods(string dllFile)
+		{
+			// Any load, lookup or construction failure is swallowed, leaving the fields null;
+			// later calls then throw NullReferenceException instead of failing here.
+			try
+			{
+				// load the global context assembly
+				var assembly = Assembly.LoadFrom(dllFile);
+				// The proxy type name is fixed here, independent of the placeholders substituted
+				// into the template.
+				Type globalContextType = assembly.GetType("Autodesk.SubassemblyComposer.CivilRuntime.SYSATIX_CarriagewayV2", true);
+				_DrawMethod = globalContextType.GetMethod("Draw");
+				_GetLogicalNamesMethod = globalContextType.GetMethod("GetLogicalNames");
+				_GetInputParametersMethod = globalContextType.GetMethod("GetInputParameters");
+				_GetOutputParametersMethod = globalContextType.GetMethod("GetOutputParameters");
+
+				_subassemblyProxy = Activator.CreateInstance(globalContextType);
+			}
+			catch(Exception)
+			{
+			}
+		}
+		
+		private static void CompileCodes(string sourceCodes, string[] assembliesReferenced, string outputDLLPath)
+		{
+			// Use the C# compiler to generate the .dll
+			var options = new CompilerParameters(assembliesReferenced, outputDLLPath, true);
+			options.GenerateExecutable = false;
+			
+			using (CSharpCodeProvider provider = new CSharpCodeProvider())
+			{
+				CompilerResults cr = provider.CompileAssemblyFromSource(options, new string[] { sourceCodes });
+				if (cr.Errors.HasErrors)
+				{
+					// Thrown from the static constructor, this surfaces as
+					// TypeInitializationException and the class stays unusable for the rest of the
+					// process.
+					throw new System.ApplicationException("Failed to compile assembly from source!" + cr.Errors.ToString());
+				}
+			}
+		}
+		
+		/// <summary>
+		/// Each call forwards to the shared proxy instance with no arguments, whatever instance it
+		/// is made on.
+		/// </summary>
+		public void Draw()
+		{
+			_DrawMethod.Invoke(_subassemblyProxy, null); 
+		}
+		
+		public void GetLogicalNames()
+		{
+			_GetLogicalNamesMethod.Invoke(_subassemblyProxy, null); 
+		}
+		
+		public void GetOutputParameters()
+		{
+			_GetOutputParametersMethod.Invoke(_subassemblyProxy, null); 
+		}
+		
+		public void GetInputParameters()
+		{
+			_GetInputParametersMethod.Invoke(_subassemblyProxy, null); 
+		}
+	}
+}

@@ -1,0 +1,140 @@
+namespace Subassembly
+{
+    using System;
+    using System.CodeDom.Compiler;
+    using System.IO;
+    using System.Reflection;
+    using System.Windows.Forms;
+
+    using Microsoft.CSharp;
+
+    internal class SYSATIX_BritishChannel
+    {
+        /// <summary>
+        /// Runs once, before first use of the type. Rebuilds the proxy library when it is missing
+        /// or older than the template, then loads it.
+        /// </summary>
+        static SYSATIX_BritishChannel()
+        {
+            // The library sits beside this assembly, while the template is looked up beside the
+            // host executable; the two folders can differ.
+            string executableDir = Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location);
+            string dllFile = Path.Combine(executableDir, "b03c4e1ce43541349fcfb4dbd53e53a7_Proxy.dll");
+            
+            string assemblyDir = Path.GetDirectoryName(Application.ExecutablePath);
+            string templateTemplateFile = Path.Combine(assemblyDir, "ProxyDllTemplate.tpl");
+
+            bool outOfDate = false;
+            if (!File.Exists(dllFile))
+            {
+                outOfDate = true;
+            }
+            else
+            {
+                if (File.Exists(templateTemplateFile))
+                {
+                    DateTime proxyDLLModified = File.GetLastWriteTime(dllFile);
+                    DateTime templateTemplateModified = File.GetLastWriteTime(templateTemplateFile);
+                    // Only a strictly older library is rebuilt; equal write times keep the
+                    // existing one.
+                    if (proxyDLLModified < templateTemplateModified)
+                        outOfDate = true;
+                }
+                else
+                {
+                    // use the existing dll if template file doesn't exist
+                    return;
+                }
+            }   
+
+            if (outOfDate)
+            {
+                string sourceCodes = File.ReadAllText(templateTemplateFile);
+                sourceCodes = sourceCodes.Replace("%SubassemblyClassName_Proxy%", "SYSATIX_BritishChannel");
+                sourceCodes = sourceCodes.Replace("%XamlFileName_Proxy%", "b03c4e1ce43541349fcfb4dbd53e53a7");
+                sourceCodes = sourceCodes.Replace("%Version_Proxy%", "13.0.613.0");
+
+                string assembly_System_Windows_Forms = "System.Windows.Forms.dll";
+                string assembly_Microsoft_CSharp = "Microsoft.CSharp.dll";
+                string assembly_System = "System.dll";
+
+                string[] assembliesReferenced = new string[] { assembly_System_Windows_Forms, assembly_Microsoft_CSharp, assembly_System };
+
+                // The old library is removed first, so a failed compile leaves no library behind.
+                if (File.Exists(dllFile))
+                    File.Delete(dllFile);
+                CompileCodes(sourceCodes, assembliesReferenced, dllFile);
+            }
+
+            InitializeMethods(dllFile);
+        }
+
+        private static void InitializeMethods(string dllFile)
+        {
+            // Any load, lookup or construction failure is swallowed, leaving some fields null; the
+            // instance methods then throw NullReferenceException.
+            try
+            {
+                Assembly subassemblyDllAssembly = Assembly.LoadFrom(dllFile);
+                Type _subassemblyProxyType = subassemblyDllAssembly.GetType("Autodesk.SubassemblyComposer.CivilRuntime.SYSATIX_BritishChannel", true);
+                _DrawMethod = _subassemblyProxyType.GetMethod("Draw");
+                _GetLogicalNamesMethod = _subassemblyProxyType.GetMethod("GetLogicalNames");
+                _GetInputParametersMethod = _subassemblyProxyType.GetMethod("GetInputParameters");
+                _GetOutputParametersMethod = _subassemblyProxyType.GetMethod("GetOutputParameters");
+
+                _subassemblyProxy = Activator.CreateInstance(_subassemblyProxyType);
+            }
+            catch (Exception)
+            {
+            }
+        }
+
+        private static void CompileCodes(string sourceCodes, string[] assembliesReferenced, string outputDLLPath)
+        {
+            // The third argument asks for debug information in the output.
+            CompilerParameters compileParameters = new CompilerParameters(assembliesReferenced, outputDLLPath, true);
+            compileParameters.GenerateExecutable = false;
+
+            using (CSharpCodeProvider compiler = new CSharpCodeProvider())
+            {
+                CompilerResults compileResult = compiler.CompileAssemblyFromSource(compileParameters, sourceCodes);
+                if (compileResult.Errors.HasErrors)
+                {
+                    // A compile error escapes the static constructor, so the type fails to
+                    // initialise and later uses of it throw TypeInitializationException.
+                    throw new ApplicationException("Failed to compile assembly from source!" + compileResult.Errors.ToString());
+                }
+            }
+        }
+
+        static object _subassemblyProxy = null;
+        static MethodInfo _DrawMethod = null;
+        static MethodInfo _GetLogicalNamesMethod = null;
+        static MethodInfo _GetInputParametersMethod = null;
+        static MethodInfo _GetOutputParametersMethod = null;
+
+        /// <summary>
+        /// Each call goes through the single shared proxy instance with no arguments, and its
+        /// return value is discarded.
+        /// </summary>
+        public void Draw()
+        {
+            _DrawMethod.Invoke(_subassemblyProxy, null);
+        }
+
+        public void GetLogicalNames()
+        {
+            _GetLogicalNamesMethod.Invoke(_subassemblyProxy, null);
+        }
+
+        public void GetOutputParameters()
+        {
+            _GetOutputParametersMethod.Invoke(_subassemblyProxy, null);
+        }
+
+        public void GetInputParameters()
+        {
+            _GetInputParametersMethod.Invoke(_subassemblyProxy, null);
+        }
+    }
+}
