@@ -55,8 +55,8 @@ namespace OpenDWGFromHelpDirCS
                 // Get path from helpprefix
                 int LastBSlashIndex = obj.LastIndexOf('\\');
                 // This keeps everything up to and including the last backslash. With no backslash,
-                // LastIndexOf gives -1 and Remove(0) leaves an empty string.
-                obj = obj.Remove(LastBSlashIndex + 1);
+                // LastIndexOf gives -1 and Substring(0, 0) leaves an empty string.
+                obj = obj.Substring(0, LastBSlashIndex + 1);
 
                 // Create path of file
                 string filepath = obj + fname + ".dwg";
@@ -99,7 +99,7 @@ namespace OpenDWGFromHelpDirCS
                 
                 // Get path from helpprefix
                 int LastBSlashIndex = obj.LastIndexOf('\\');
-                obj = obj.Remove(LastBSlashIndex + 1);
+                obj = obj.Substring(0, LastBSlashIndex + 1);
 
                 // Create path of file
                 string filepath = obj + fname;
