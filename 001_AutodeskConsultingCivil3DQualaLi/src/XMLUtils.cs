@@ -62,7 +62,7 @@ namespace Autodesk.Consulting.Civil3D.QualaLin
 
             dwgs.Add(dwg);
         }
-        internal static void CreateXMLFile(string xmlfile, string xmlRootNode)
+        internal static void CreateXMLFile(string xmlFile, string xmlRootNode)
         {
             // An existing file is left as it is. Only a missing file is created, holding just an
             // empty root element.
