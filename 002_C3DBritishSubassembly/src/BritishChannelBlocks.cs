@@ -65,7 +65,7 @@ namespace C3DBritishSubassembly
             // left.
             if (vSide.Value == PlacementSide.Left)
             {
-                Matrix mirror = new Matrix();
+                Matrix mirror = Matrix.Identity;
                 mirror = mirror.MirrorX();
                 oPath.Transform = mirror;
             }

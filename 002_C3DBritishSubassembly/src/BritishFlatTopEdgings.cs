@@ -55,7 +55,7 @@ namespace C3DBritishSubassembly
             // only the transform is stored.
             if (vSide.Value == PlacementSide.Left)
             {
-                Matrix mirror = new Matrix();
+                Matrix mirror = Matrix.Identity;
                 mirror = mirror.MirrorX();
                 oPath.Transform = mirror;
             }

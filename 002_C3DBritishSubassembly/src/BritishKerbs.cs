@@ -74,7 +74,7 @@ namespace C3DBritishSubassembly
             // The mirror only sets a transform, so it can come before or after adding points.
             if (vSide.Value == PlacementSide.Left)
             {
-                Matrix mirror = new Matrix();
+                Matrix mirror = Matrix.Identity;
                 mirror = mirror.MirrorX();
                 oPath.Transform = mirror;
             }

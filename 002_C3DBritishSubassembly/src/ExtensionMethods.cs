@@ -6,6 +6,7 @@ using Autodesk.AutoCAD.Geometry;
 using Autodesk.Civil.DatabaseServices;
 using Autodesk.Civil.Roadway.DatabaseServices;
 using Autodesk.Civil.Land.DatabaseServices;
+using Point = System.Windows.Point;
 
 namespace C3DBritishSubassembly
 {

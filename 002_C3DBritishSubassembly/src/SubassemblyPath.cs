@@ -43,9 +43,9 @@ namespace C3DBritishSubassembly
 
         /// <summary>
         /// Applied to every point in Draw. Only points added before that call are affected; a
-        /// Matrix left at its default is all zero, so every point collapses onto the origin.
+        /// Matrix starts at identity, so an untransformed path is drawn as it was added.
         /// </summary>
-        public Matrix Transform { get; set; }
+        public Matrix Transform { get; set; } = Matrix.Identity;
         
         /// <summary>
         /// The list of edges along the path.
