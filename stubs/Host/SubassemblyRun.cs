@@ -52,7 +52,8 @@ namespace Host
         private static void SetInput(CorridorState corridor, string input)
         {
             int eq = input.IndexOf('=');
-            string name = eq > 0 ? input.Substring(0, eq) : input, value = input.Substring(eq + 1);
+            if (eq < 1) throw new ArgumentException("Expected Name=Value: " + input);
+            string name = input.Substring(0, eq), value = input.Substring(eq + 1);
             if (corridor.ParamsLong.Contains(name)) corridor.ParamsLong.Add(name, int.Parse(value, CultureInfo.InvariantCulture));
             else if (corridor.ParamsDouble.Contains(name)) corridor.ParamsDouble.Add(name, double.Parse(value, CultureInfo.InvariantCulture));
             else if (corridor.ParamsString.Contains(name)) corridor.ParamsString.Add(name, value);

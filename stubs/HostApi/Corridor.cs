@@ -191,8 +191,7 @@ namespace Autodesk.Civil.Roadway.DatabaseServices
 
     public class Shape
     {
-        internal Shape(int index, Link[] links, string code) { Index = index; Links = links; Code = code; }
-        public int Index { get; }
+        internal Shape(Link[] links, string code) { Links = links; Code = code; }
         public Link[] Links { get; }
         public string Code { get; }
     }
@@ -213,6 +212,6 @@ namespace Autodesk.Civil.Roadway.DatabaseServices
     public class ShapeCollection : ReadOnlyCollection<Shape>
     {
         internal ShapeCollection() : base(new List<Shape>()) { }
-        public Shape Add(Link[] links, string code) { var s = new Shape(Count, links.ToArray(), code); Items.Add(s); return s; }
+        public Shape Add(Link[] links, string code) { var s = new Shape(links.ToArray(), code); Items.Add(s); return s; }
     }
 }
