@@ -1,6 +1,6 @@
 // Stand-in for the host program (the CAD application that loads the parts).
 //   Host run <part.dll> <Namespace.Class> [Name=Value ...]   runs a subassembly as the corridor engine does
-//   Host [--help <folder>] [<drawing>]                        the command line, read from standard input
+//   Host [--help <folder>] [--qnew <template>] [<drawing>]    the command line, read from standard input
 using System;
 
 namespace Host
