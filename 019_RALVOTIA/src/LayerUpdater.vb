@@ -199,8 +199,8 @@ Public Module LayerUpdater
     End Function
 
     ''' <summary>
-    ''' Adds, with default settings, each layer that a template object default names and that
-    ''' neither the drawing nor the template's layer table held. Returns (name, name) per layer.
+    ''' Adds, with default settings, each layer that a template object default names and the
+    ''' drawing lacks. Returns (name, name) per layer added.
     ''' </summary>
     Function AddMissingObjectLayers(ByVal doc As Document, ByVal SourceObjectLayerNames As List(Of KeyValuePair(Of String, String))) As List(Of KeyValuePair(Of String, String))
         Dim added As New List(Of KeyValuePair(Of String, String))

@@ -31,7 +31,7 @@ namespace Autodesk.Civil.Settings
         /// <summary>The setting of one object type; a type the drawing holds none for starts on layer "0".</summary>
         public SettingsObjectLayer GetObjectLayerSetting(SettingsObjectLayerType settingsType)
         {
-            SettingsObjectLayer setting = database.Objects.OfType<SettingsObjectLayer>().FirstOrDefault(s => s.ObjectType == settingsType);
+            SettingsObjectLayer setting = database.ObjectsNotErased.OfType<SettingsObjectLayer>().FirstOrDefault(s => s.ObjectType == settingsType);
             if (setting == null) database.Add(setting = new SettingsObjectLayer { ObjectType = settingsType });
             return setting;
         }

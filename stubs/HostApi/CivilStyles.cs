@@ -31,8 +31,7 @@ namespace Autodesk.Civil.DatabaseServices.Styles
         private readonly Type kind;
         internal StyleCollectionBase(Database database, Type kind) { this.database = database; this.kind = kind; }
 
-        protected ObjectId[] Ids => database.Objects.Where(o => kind.IsInstanceOfType(o)).Select(o => o.ObjectId).ToArray();
-        public int Count => Ids.Length;
+        protected ObjectId[] Ids => database.ObjectsNotErased.Where(o => kind.IsInstanceOfType(o)).Select(o => o.ObjectId).ToArray();
         public IEnumerator GetEnumerator() => Ids.GetEnumerator();
     }
 

@@ -13,24 +13,23 @@ namespace Autodesk.AutoCAD.LayerManager
         public LayerFilterTree() { Root = new LayerFilter { Name = "All", AllowDelete = false }; }
         public LayerFilter Root { get; private set; }
 
-        internal LayerFilterTree Copy() => new LayerFilterTree { Root = Root.Copy(null) };
+        internal LayerFilterTree Copy() => new LayerFilterTree { Root = Root.Copy() };
     }
 
     public class LayerFilter
     {
-        public LayerFilter() { NestedFilters = new LayerFilterCollection(this); }
+        public LayerFilter() { NestedFilters = new LayerFilterCollection(); }
 
         public string Name { get; set; } = "";
         /// <summary>The rule a layer must meet to be shown, e.g. NAME=="C-*".</summary>
         public string FilterExpression { get; set; } = "";
         public bool AllowDelete { get; set; } = true;
-        public LayerFilter Parent { get; internal set; }
         public LayerFilterCollection NestedFilters { get; }
 
-        internal LayerFilter Copy(LayerFilter parent)
+        internal LayerFilter Copy()
         {
-            var copy = new LayerFilter { Name = Name, FilterExpression = FilterExpression, AllowDelete = AllowDelete, Parent = parent };
-            foreach (LayerFilter nested in NestedFilters) copy.NestedFilters.Add(nested.Copy(copy));
+            var copy = new LayerFilter { Name = Name, FilterExpression = FilterExpression, AllowDelete = AllowDelete };
+            foreach (LayerFilter nested in NestedFilters) copy.NestedFilters.Add(nested.Copy());
             return copy;
         }
     }
@@ -38,12 +37,9 @@ namespace Autodesk.AutoCAD.LayerManager
     public class LayerFilterCollection : IEnumerable
     {
         private readonly List<LayerFilter> filters = new List<LayerFilter>();
-        private readonly LayerFilter owner;
-        internal LayerFilterCollection(LayerFilter owner) { this.owner = owner; }
+        internal LayerFilterCollection() { }
 
-        public int Count => filters.Count;
-        public LayerFilter this[int index] => filters[index];
-        public void Add(LayerFilter value) { value.Parent = owner; filters.Add(value); }
+        public void Add(LayerFilter value) { filters.Add(value); }
         public void Remove(LayerFilter value) { filters.Remove(value); }
         public IEnumerator GetEnumerator() => filters.ToList().GetEnumerator();
     }

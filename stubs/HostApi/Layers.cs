@@ -9,45 +9,27 @@ using System.Linq;
 
 namespace Autodesk.AutoCAD.Colors
 {
-    public enum ColorMethod { ByLayer = 192, ByBlock = 193, ByColor = 194, ByAci = 195 }
+    public enum ColorMethod { ByLayer = 192, ByBlock = 193, ByAci = 195 }
 
-    /// <summary>An index colour (1-255) or a true colour.</summary>
+    /// <summary>An index colour (1-255).</summary>
     public sealed class Color
     {
-        private Color(ColorMethod method, short index, byte red, byte green, byte blue)
-        {
-            ColorMethod = method; ColorIndex = index; Red = red; Green = green; Blue = blue;
-        }
+        private Color(ColorMethod method, short index) { ColorMethod = method; ColorIndex = index; }
 
         public ColorMethod ColorMethod { get; }
         public short ColorIndex { get; }
-        public byte Red { get; }
-        public byte Green { get; }
-        public byte Blue { get; }
 
-        public static Color FromColorIndex(ColorMethod colorMethod, short colorIndex) => new Color(colorMethod, colorIndex, 0, 0, 0);
-        public static Color FromRgb(byte red, byte green, byte blue) => new Color(ColorMethod.ByColor, -1, red, green, blue);
+        public static Color FromColorIndex(ColorMethod colorMethod, short colorIndex) => new Color(colorMethod, colorIndex);
 
-        public override string ToString() => ColorMethod == ColorMethod.ByColor ? Red + "," + Green + "," + Blue : ColorIndex.ToString();
-        public override bool Equals(object obj) => obj is Color c && c.ToString() == ToString();
-        public override int GetHashCode() => ToString().GetHashCode();
-
-        /// <summary>Drawing file form: an index ("3") or red,green,blue ("255,128,0").</summary>
-        internal static Color Parse(string text)
-        {
-            string[] v = text.Split(',');
-            return v.Length == 3 ? FromRgb(byte.Parse(v[0]), byte.Parse(v[1]), byte.Parse(v[2]))
-                                 : FromColorIndex(ColorMethod.ByAci, short.Parse(text));
-        }
+        /// <summary>Drawing file form: the index, e.g. "3".</summary>
+        internal static Color Parse(string text) => FromColorIndex(ColorMethod.ByAci, short.Parse(text));
     }
 
     /// <summary>Alpha 255 is opaque, 0 fully transparent.</summary>
     public struct Transparency
     {
-        public Transparency(byte alpha) { Alpha = alpha; IsByAlpha = true; }
+        public Transparency(byte alpha) { Alpha = alpha; }
         public byte Alpha { get; }
-        public bool IsByAlpha { get; }
-        public override string ToString() => Alpha.ToString();
         internal static Transparency Parse(string text) => new Transparency(byte.Parse(text));
     }
 }
@@ -75,7 +57,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             set
             {
                 if (Database != null && base.Name.Length > 0)
-                    foreach (Entity entity in Database.Objects.OfType<Entity>().Where(e => string.Equals(e.Layer, base.Name, StringComparison.OrdinalIgnoreCase)))
+                    foreach (Entity entity in Database.ObjectsNotErased.OfType<Entity>().Where(e => string.Equals(e.Layer, base.Name, StringComparison.OrdinalIgnoreCase)))
                         entity.Layer = value;
                 base.Name = value;
             }
@@ -98,30 +80,20 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public MeasurementValue Measurement { get; set; } = MeasurementValue.English;
 
         /// <summary>Stand-in: every object of the database that is not erased.</summary>
-        internal IEnumerable<DBObject> Objects => objects.Values.Where(o => !o.IsErased);
+        internal IEnumerable<DBObject> ObjectsNotErased => objects.Values.Where(o => !o.IsErased);
 
         /// <summary>Adds the named linetype from a linetype definition file of the host's
-        /// support folder (Support beside the host program). Lines "*NAME,description" start a linetype.</summary>
+        /// support folder (Support beside the host program), where "*NAME,description" starts one.</summary>
         public void LoadLineTypeFile(string ltName, string filename)
         {
             string file = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Support", filename);
             if (!File.Exists(file)) throw new Runtime.Exception(Runtime.ErrorStatus.FileNotFound, "File not found: " + filename);
             var table = (LinetypeTable)LinetypeTableId.GetObject(OpenMode.ForWrite);
-            foreach (string line in File.ReadAllLines(file).Where(l => l.StartsWith("*")))
-            {
-                string[] head = line.Substring(1).Split(new[] { ',' }, 2);
-                if (!string.Equals(head[0].Trim(), ltName, StringComparison.OrdinalIgnoreCase)) continue;
-                if (table.Has(head[0].Trim())) throw new Runtime.Exception(Runtime.ErrorStatus.DuplicateRecordName);
-                table.Add(new LinetypeTableRecord { Name = head[0].Trim(), AsciiDescription = head.Length > 1 ? head[1].Trim() : "" });
-                return;
-            }
+            string name = File.ReadAllLines(file).Where(l => l.StartsWith("*")).Select(l => l.Substring(1).Split(',')[0].Trim())
+                .FirstOrDefault(n => string.Equals(n, ltName, StringComparison.OrdinalIgnoreCase));
+            if (name != null) { table.Add(new LinetypeTableRecord { Name = name }); return; }
             throw new Runtime.Exception(Runtime.ErrorStatus.KeyNotFound, "Linetype " + ltName + " not in " + filename);
         }
-    }
-
-    public partial class LinetypeTableRecord
-    {
-        public string AsciiDescription { get; set; } = "";
     }
 
     /// <summary>Plain entities of the sample drawings.</summary>

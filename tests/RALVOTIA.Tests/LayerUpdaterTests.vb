@@ -49,9 +49,12 @@ Public Class LayerUpdaterTests
         Return ms.Cast(Of ObjectId)().Select(Function(id) CType(id.GetObject(OpenMode.ForRead), Entity).Layer).ToList()
     End Function
 
+    Private Function Nested(filter As Autodesk.AutoCAD.LayerManager.LayerFilter) As List(Of Autodesk.AutoCAD.LayerManager.LayerFilter)
+        Return filter.NestedFilters.Cast(Of Autodesk.AutoCAD.LayerManager.LayerFilter)().ToList()
+    End Function
+
     Private Function FilterNames(filter As Autodesk.AutoCAD.LayerManager.LayerFilter) As String
-        Return String.Join(",", filter.NestedFilters.Cast(Of Autodesk.AutoCAD.LayerManager.LayerFilter)().Select(
-            Function(f) f.Name & If(f.NestedFilters.Count > 0, "(" & FilterNames(f) & ")", "")))
+        Return String.Join(",", Nested(filter).Select(Function(f) f.Name & If(Nested(f).Any(), "(" & FilterNames(f) & ")", "")))
     End Function
 
     <Fact>
@@ -112,7 +115,7 @@ Public Class LayerUpdaterTests
 
         Assert.Equal({"C-ROAD-KERB", "C-ALGN", "C-PROF", "C-PROF", "C-ALGN", "SURVEY$0$C-ROAD-KERB", "XREF$0$MISC"}, EntityLayers(db))
         Assert.Equal("Civil(Roads,Drainage),Annotation", FilterNames(db.LayerFilters.Root))
-        Assert.Equal("NAME==""C-*""", db.LayerFilters.Root.NestedFilters(0).FilterExpression)
+        Assert.Equal("NAME==""C-*""", Nested(db.LayerFilters.Root)(0).FilterExpression)
     End Sub
 
     ''' <summary>Filters Only, as its handler joins the two functions.</summary>
@@ -132,7 +135,7 @@ Public Class LayerUpdaterTests
         Dim db = OpenLegacy().Database
         FiltersOnly(db, False)
         Assert.Equal("Civil(Roads,Old Stuff,Drainage),Legacy,Annotation", FilterNames(db.LayerFilters.Root))
-        Assert.Equal("NAME==""C-ROAD*""", db.LayerFilters.Root.NestedFilters(0).NestedFilters(0).FilterExpression)
+        Assert.Equal("NAME==""C-ROAD*""", Nested(Nested(db.LayerFilters.Root)(0))(0).FilterExpression)
         FiltersOnly(db, True)
         Assert.Equal("Civil(Roads,Drainage),Annotation", FilterNames(db.LayerFilters.Root))
     End Sub
