@@ -161,8 +161,14 @@ Public Class LayerUpdaterTests
         ' The path HandleTest (button HandleTest) reads; under MONO_IOMAP=all it lands in c:/autodesk/.
         Dim mapping = "c:\autodesk\SYSATIX_Layer_Handles.csv"
         Directory.CreateDirectory(Path.GetDirectoryName(mapping))
+        Dim fresh = "c:\autodesk\new\SYSATIX_Layer_Handles.csv"
         File.WriteAllText(mapping, "ROAD_KERB,302,102,OLD-NAME,Old.dwt,2018" & vbLf)
         Try
+            ' A missing file (and folder) is written afresh: one row per template layer.
+            HandleFile(fresh, Template, 2021)
+            Assert.Equal("0,10,10,0,LayerTemplate.dwt,2021", File.ReadAllLines(fresh)(0))
+            Assert.Equal(118, File.ReadAllLines(fresh).Length)
+
             HandleFile(mapping, Template, 2021)
             Dim rows = File.ReadAllLines(mapping)
             Assert.Equal(118, rows.Length)
@@ -179,6 +185,7 @@ Public Class LayerUpdaterTests
             Assert.Contains("Info: 2 of 118 rows of SYSATIX_Layer_Handles.csv match the current drawing", text)
         Finally
             File.Delete(mapping)
+            File.Delete(fresh)
         End Try
     End Sub
 
