@@ -66,13 +66,12 @@ Public Class PaletteTests
 
     <Fact>
     Public Sub CreateReportWritesTheCheckedLines()
-        Dim folder As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
-        Directory.CreateDirectory(folder)
+        Dim report As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName() & ".csv")
         Sites.SelectedIndex = 1
         Lines.Items(0).Checked = True
         Lines.Items(1).Checked = True
         Lines.Items.Add("Kerb Left,Road North")
-        Palette.Controls("TXT_ReportName").Text = Path.Combine(folder, "report.csv")
+        Palette.Controls("TXT_ReportName").Text = report
         ' The written report is then opened; where that fails (Mono opens no file that is not
         ' executable) the message box that says so is closed.
         Dim closer As New Timer With {.Interval = 200}
@@ -82,7 +81,7 @@ Public Class PaletteTests
         closer.Stop()
         Assert.Equal({"Edge", "X, Y, Z", "", "300,400,5.5", "320.123,400,5.5", "320.123,425.5,5.75", "",
                       "Outline", "X, Y, Z", "", "290,390, 0.000", "330,390, 0.000", "330,430, 0.000", "",
-                      ""}, File.ReadAllLines(Path.Combine(folder, "report.csv")))
+                      ""}, File.ReadAllLines(report))
     End Sub
 
 End Class
