@@ -26,8 +26,6 @@ namespace Autodesk.Civil.DatabaseServices
     {
         private readonly List<FeatureLine> featureLines = new List<FeatureLine>();
 
-        public string Name { get; set; } = "";
-
         internal void Add(FeatureLine line) { featureLines.Add(line); }
 
         public ObjectIdCollection GetFeatureLineIds() => new ObjectIdCollection(featureLines.Where(f => !f.IsErased).Select(f => f.ObjectId));
@@ -45,7 +43,8 @@ namespace Autodesk.Civil.DatabaseServices
         internal bool Is2d { get; set; }
 
         /// <summary>A new polyline through the vertices, not in any database.</summary>
-        public Entity BaseCurve => Is2d ? new Polyline(Vertices.Select(p => new Point2d(p.X, p.Y))) : (Entity)new Polyline3d(Vertices);
+        public AutoCAD.DatabaseServices.Entity BaseCurve
+            => Is2d ? new Polyline(Vertices.Select(p => new Point2d(p.X, p.Y))) : (AutoCAD.DatabaseServices.Entity)new Polyline3d(Vertices);
 
         /// <summary>The line goes into model space and joins its site.</summary>
         internal protected override void OnRead()
