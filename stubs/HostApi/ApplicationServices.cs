@@ -1,7 +1,6 @@
 // Stand-in for the host's application services (Autodesk.AutoCAD.ApplicationServices): the
 // documents open in the host, the active one and the system variables. Called members only.
 using System;
-using System.Collections;
 using System.Collections.Generic;
 using System.IO;
 using Autodesk.AutoCAD.DatabaseServices;
@@ -35,21 +34,16 @@ namespace Autodesk.AutoCAD.ApplicationServices
         public static void SetSystemVariable(string name, object value) => Core.Application.SetSystemVariable(name, value);
     }
 
-    public partial class DocumentCollection : IEnumerable
+    public partial class DocumentCollection
     {
-        private readonly List<Document> documents = new List<Document>();
         private int untitled;
 
         public Document MdiActiveDocument { get; set; }
-        public int Count => documents.Count;
-        public IEnumerator GetEnumerator() => documents.GetEnumerator();
 
         /// <summary>Stand-in: a new drawing, as the host makes one at its start.</summary>
         public Document AddNew()
         {
-            var doc = new Document("Drawing" + (++untitled) + ".dwg", new Database(true, false));
-            documents.Add(doc);
-            return doc;
+            return new Document("Drawing" + (++untitled) + ".dwg", new Database(true, false));
         }
 
         internal Document OpenFile(string fileName)
@@ -57,9 +51,7 @@ namespace Autodesk.AutoCAD.ApplicationServices
             string full = Path.GetFullPath(fileName);
             var db = new Database(false, false);
             db.ReadDwgFile(full, FileShare.Read, true, "");
-            var doc = new Document(full, db);
-            documents.Add(doc);
-            return doc;
+            return new Document(full, db);
         }
     }
 

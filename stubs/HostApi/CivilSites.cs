@@ -74,11 +74,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public IEnumerator GetEnumerator()
         {
             foreach (PolylineVertex3d vertex in vertices)
-                if (vertex.Database == null && Database != null)
-                {
-                    Database.Add(vertex);
-                    vertex.OwnerId = ObjectId;
-                }
+                if (vertex.Database == null && Database != null) Database.Add(vertex);
             return vertices.Select(v => v.ObjectId).ToList().GetEnumerator();
         }
     }

@@ -88,9 +88,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public static ObjectId Null => new ObjectId();
         public bool IsNull => Object == null;
         public bool IsErased => Object != null && Object.IsErased;
-        public bool IsValid => Object != null;
         public Handle Handle => Object == null ? new Handle(0) : Object.Handle;
-        public Database Database => Object?.Database;
 
         public DBObject GetObject(OpenMode mode)
         {
@@ -108,12 +106,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
     public class ObjectIdCollection : IEnumerable
     {
         private readonly List<ObjectId> ids = new List<ObjectId>();
-        public ObjectIdCollection() { }
         public ObjectIdCollection(IEnumerable<ObjectId> ids) { this.ids.AddRange(ids); }
-        public int Count => ids.Count;
-        public ObjectId this[int index] => ids[index];
-        public int Add(ObjectId id) { ids.Add(id); return ids.Count - 1; }
-        public bool Contains(ObjectId id) => ids.Contains(id);
         public IEnumerator GetEnumerator() => ids.GetEnumerator();
     }
 
@@ -122,7 +115,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
         public Database Database { get; internal set; }
         public Handle Handle { get; internal set; }
         public ObjectId ObjectId => Database == null ? ObjectId.Null : new ObjectId(this);
-        public ObjectId OwnerId { get; internal set; }
         public bool IsErased { get; private set; }
 
         public void Erase() { Erase(true); }
@@ -184,7 +176,6 @@ namespace Autodesk.AutoCAD.DatabaseServices
         {
             if (Has(value.Name)) throw new Runtime.Exception(Runtime.ErrorStatus.DuplicateRecordName);
             if (value.Database == null) Database.Add(value);
-            value.OwnerId = ObjectId;
             records.Add(value);
             return value.ObjectId;
         }
@@ -220,11 +211,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
             return entity.ObjectId;
         }
 
-        internal void Own(Entity entity)
-        {
-            entity.OwnerId = ObjectId;
-            entities.Add(entity);
-        }
+        internal void Own(Entity entity) { entities.Add(entity); }
 
         public IEnumerator GetEnumerator() => entities.Where(e => !e.IsErased).Select(e => e.ObjectId).ToList().GetEnumerator();
     }

@@ -21,8 +21,6 @@ namespace Autodesk.AutoCAD.EditorInput
 
         internal Editor(Document document) { this.document = document; }
 
-        public Document Document => document;
-
         public void WriteMessage(string message, params object[] parameter)
         {
             Console.Out.Write(parameter == null || parameter.Length == 0 ? message : string.Format(message, parameter));

@@ -8,9 +8,8 @@ namespace Autodesk.AutoCAD.Runtime
     public class ProgressMeter : IDisposable
     {
         private int limit = 100, position;
-        private string label = "";
 
-        public void Start(string displayString) { label = displayString; position = 0; }
+        public void Start(string displayString) { position = 0; }
         public void SetLimit(int max) { limit = Math.Max(1, max); }
         public void MeterProgress() { position = Math.Min(limit, position + 1); }
         public void Stop() { position = 0; }
