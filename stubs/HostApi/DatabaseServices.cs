@@ -137,7 +137,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
     public abstract partial class SymbolTableRecord : DBObject
     {
-        public string Name { get; set; } = "";
+        public virtual string Name { get; set; } = "";
 
         /// <summary>The table that a record of this kind belongs to.</summary>
         internal virtual ObjectId TableId(Database db) => ObjectId.Null;

@@ -51,7 +51,7 @@ namespace Autodesk.AutoCAD.DatabaseServices
     {
         /// <summary>Stand-in: entities name their layer, so a rename carries them along, as the
         /// host's layer ids do.</summary>
-        public new string Name
+        public override string Name
         {
             get => base.Name;
             set
