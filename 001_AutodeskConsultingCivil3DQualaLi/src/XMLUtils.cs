@@ -96,20 +96,16 @@ namespace Autodesk.Consulting.Civil3D.QualaLin
         {
             var serializer2 = new XmlSerializer(typeof(List<DrawingExport>));
 
-            if (File.Exists(xmlFile))
-            {
-                string propertyName = "DrawingName";
-                string value = oDocument.Name;
+            string propertyName = "DrawingName";
+            string value = oDocument.Name;
 
-                // The entry keyed by this document's name is dropped before the passed settings
-                // are appended, so re-saving replaces that entry rather than adding another copy.
-                Delete_XMLNode(ref dwgs, propertyName, value);
+            // The entry keyed by this document's name is dropped before the passed settings
+            // are appended, so re-saving replaces that entry rather than adding another copy.
+            Delete_XMLNode(ref dwgs, propertyName, value);
 
-                dwgs.Add(dwg);
-            }
+            dwgs.Add(dwg);
 
             // Passing false overwrites the file, and the whole list of every drawing is written.
-            // When no file existed yet, dwgs is written as it stands, without the passed dwg.
             StreamWriter sw = new StreamWriter(xmlFile, false);
             serializer2.Serialize(sw, dwgs);
             sw.Close();

@@ -579,8 +579,7 @@ Public Class FrontEndGUI
         ' is that of the first.
         MsgBox("array is " & UBound(DwtArray, 2) & " x " & UBound(DwtArray, 1))
         Acaddoc.Editor.WriteMessage(vbLf & "INFO:- ")
-        ' The loop stops one short of the upper bound, so the last row is not printed.
-        For i = 0 To UBound(DwtArray, 1) - 1
+        For i = 0 To UBound(DwtArray, 1)
             Acaddoc.Editor.WriteMessage(DwtArray(i, 0) & "- ")
         Next
 

@@ -27,10 +27,16 @@ namespace Autodesk.AutoCAD.DatabaseServices
 
         internal static void Read(Database db, string fileName)
         {
-            if (!File.Exists(fileName)) throw new Runtime.Exception(Runtime.ErrorStatus.FileNotFound, "File not found: " + fileName);
+            // Not File.Exists: under Mono's MONO_IOMAP it refuses some paths (a drive letter) that reading takes.
+            string[] lines;
+            try { lines = File.ReadAllLines(fileName); }
+            catch (Exception e) when (e is FileNotFoundException || e is DirectoryNotFoundException)
+            {
+                throw new Runtime.Exception(Runtime.ErrorStatus.FileNotFound, "File not found: " + fileName);
+            }
             var records = new List<KeyValuePair<object, string[]>>();
             var later = new List<KeyValuePair<DBObject, string[]>>();
-            foreach (string raw in File.ReadAllLines(fileName))
+            foreach (string raw in lines)
             {
                 string line = raw.Trim();
                 if (line.Length == 0 || line.StartsWith("#")) continue;

@@ -43,6 +43,16 @@ namespace QualaLin.Tests
         }
 
         [Fact]
+        public void FirstSave_WithoutAFile_WritesThePassedSettingsInPlaceOfTheOlderEntry()
+        {
+            Document doc = Application.DocumentManager.AddNew();
+            XMLUtils.dwgs.Add(new DrawingExport { DrawingName = doc.Name, CurrentSite = "old" });
+            XMLUtils.UpdateXMLFileContents(null, null, new DrawingExport { DrawingName = doc.Name, CurrentSite = "new" }, doc);
+            XElement entry = Assert.Single(XDocument.Load(XMLUtils.xmlFile).Root.Elements("DrawingExport"));
+            Assert.Equal("new", entry.Element("CurrentSite").Value);
+        }
+
+        [Fact]
         public void InitialiseObject_GivesTheDefaults_AndAppendsTheEntry()
         {
             Document doc = Application.DocumentManager.AddNew();

@@ -158,7 +158,7 @@ Public Class LayerUpdaterTests
 
     <Fact>
     Public Sub HandleFileUpdatesTheMappingFileAndHandleTestReportsItsMatches()
-        ' The path HandleTest (button HandleTest) reads; under MONO_IOMAP=all it lands in c:/autodesk/.
+        ' The path HandleTest (button HandleTest) reads; under MONO_IOMAP=all, a file of that very name in the current folder.
         Dim mapping = "c:\autodesk\SYSATIX_Layer_Handles.csv"
         Directory.CreateDirectory(Path.GetDirectoryName(mapping))
         Dim fresh = "c:\autodesk\new\SYSATIX_Layer_Handles.csv"
@@ -169,7 +169,10 @@ Public Class LayerUpdaterTests
             Assert.Equal("0,10,10,0,LayerTemplate.dwt,2021", File.ReadAllLines(fresh)(0))
             Assert.Equal(118, File.ReadAllLines(fresh).Length)
 
-            HandleFile(mapping, Template, 2021)
+            ' Update Handle File names its template by a drive-letter path, read from the current folder.
+            Directory.CreateDirectory("C:/Users/u1")
+            File.Copy(Template, "C:/Users/u1/LayerTemplate.dwt", True)
+            HandleFile(mapping, "C:\Users\u1\LayerTemplate.dwt", 2021)
             Dim rows = File.ReadAllLines(mapping)
             Assert.Equal(118, rows.Length)
             Assert.Equal("ROAD_KERB,302,102,C-ROAD-KERB,LayerTemplate.dwt,2021", rows(0))
@@ -197,6 +200,15 @@ Public Class LayerUpdaterTests
         Assert.Equal("ROAD_EDGE", table(0, 0))
         ' STREET LIGHTS holds the handle of UTIL_LIGHT under another name, so it is not matched.
         Assert.Equal(107, PrecountTableMatches(OpenLegacy(), table))
+        ' TEST MAPPING TABLE prints every row's first column once its message box is closed.
+        Using form = ShowDialog()
+            Dim closer As New Windows.Forms.Timer With {.Interval = 200}
+            AddHandler closer.Tick, Sub() Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form)().Where(Function(f) f IsNot form).ToList().ForEach(Sub(f) f.Close())
+            closer.Start()
+            Dim printed = Output(Sub() form.Button8.PerformClick())
+            closer.Stop()
+            Assert.EndsWith("SIGN_BOUND- SIGN_BRIDGE- ", printed)
+        End Using
     End Sub
 
     <Fact>
