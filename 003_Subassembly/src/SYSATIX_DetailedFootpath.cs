@@ -43,6 +43,7 @@ namespace Subassembly
             }
             else // There is no template file to compile compileed proxy from
             {
+                InitializeMethods(proxyDLL); // Load the existing proxy DLL as it is
                 return;
             }
 
@@ -75,8 +76,7 @@ namespace Subassembly
         }
 
         /// <summary>
-        /// Any failure to load, find the type or create the instance is swallowed here, leaving the
-        /// method fields and the instance null.
+        /// Any failure to load, find the type or create the instance is thrown on with its cause.
         /// </summary>
         private static void InitializeMethods(string dllFile)
         {
@@ -97,8 +97,10 @@ namespace Subassembly
                 // Create an object instance of this proxy type
                 _subassemblyProxy = System.Activator.CreateInstance(subassemblyType);
             }
-            catch (System.Exception)
-            {}
+            catch (System.Exception ex)
+            {
+                throw new System.ApplicationException("Failed to load the proxy assembly!", ex);
+            }
         }
 
         /// <summary>
@@ -120,7 +122,7 @@ namespace Subassembly
                 if(results.Errors.HasErrors)
                 {
                     // The whole build will be aborted                     
-                    throw new System.ApplicationException("Failed to compile assembly from source!" + results.Errors.ToString());
+                    throw new System.ApplicationException("Failed to compile assembly from source!" + string.Join(System.Environment.NewLine, System.Linq.Enumerable.Cast<System.CodeDom.Compiler.CompilerError>(results.Errors)));
                 }
             }
         }

@@ -46,8 +46,8 @@ namespace Subassembly
             }
             else
             {
-                // With a library present but no template, nothing is loaded and every member stays
-                // null, so later calls find no method to invoke.
+                // With a library present but no template, the existing library is loaded as is.
+                InitializeMethods(dllFile);
                 return;
             }
 
@@ -79,8 +79,7 @@ namespace Subassembly
 
         private static void InitializeMethods(string dllFile)
         {
-            // Any load or lookup failure is swallowed; the fields keep whatever values were set
-            // before the failure.
+            // Any load or lookup failure is thrown on with its cause.
             try
             {
                 Assembly assembly = System.Reflection.Assembly.LoadFrom(dllFile);
@@ -93,8 +92,9 @@ namespace Subassembly
                 // The instance is created last, so it is null if any earlier step threw.
                 _subassemblyProxy = Activator.CreateInstance(type);
             }
-            catch (Exception)
+            catch (Exception ex)
             {
+                throw new ApplicationException("Failed to load the proxy assembly!", ex);
             }
         }
 
@@ -110,7 +110,7 @@ namespace Subassembly
 
                 if (results.Errors.HasErrors)
                 {
-                    throw new System.ApplicationException("Failed to compile assembly from source!" + results.Errors.ToString());
+                    throw new System.ApplicationException("Failed to compile assembly from source!" + string.Join(System.Environment.NewLine, System.Linq.Enumerable.Cast<System.CodeDom.Compiler.CompilerError>(results.Errors)));
                 }
             }
         }

@@ -41,8 +41,8 @@ namespace Subassembly
          {
             if (!File.Exists(templatePath))
             {
-               // A library exists but its template is gone, so it is not loaded and the fields
-               // stay null; every public method then throws NullReferenceException.
+               // A library exists but its template is gone, so the existing library is loaded as is.
+               InitializeMethods(proxyDllPath);
                return;
             }
 
@@ -98,8 +98,9 @@ namespace Subassembly
             // Created last, so any lookup failure leaves the instance null.
             _subassemblyProxy = Activator.CreateInstance(proxyType);
          }
-         catch (Exception)
+         catch (Exception ex)
          {
+            throw new ApplicationException("Failed to load the proxy assembly!", ex);
          }
       }
 

@@ -17,12 +17,13 @@ string executableDirectory = System.IO.Path.GetDirectoryName(System.Windows.Form
 string templatePath = System.IO.Path.Combine(executableDirectory, "ProxyDllTemplate.tpl");
 bool rebuildProxy;
 // Rebuild when the proxy is missing, or when it is older than the template; if the template is
-// absent but the proxy exists, the existing proxy is not loaded at all.
+// absent but the proxy exists, the existing proxy is loaded as is.
 if (!System.IO.File.Exists(proxyDllPath)) {
 rebuildProxy = true;
 } else if (System.IO.File.Exists(templatePath)) {
 rebuildProxy = System.IO.File.GetLastWriteTime(proxyDllPath) < System.IO.File.GetLastWriteTime(templatePath);
 } else {
+InitializeMethods(proxyDllPath);
 return;
 }
 if (rebuildProxy) {
@@ -37,7 +38,7 @@ string[] references = new string[] { "System.Windows.Forms.dll", "Microsoft.CSha
 if (System.IO.File.Exists(proxyDllPath)) System.IO.File.Delete(proxyDllPath);
 CompileCodes(sourceCode, references, proxyDllPath);
 }
-// Any load or lookup failure is swallowed here, leaving the method fields null.
+// Any load or lookup failure is thrown on with its cause.
 InitializeMethods(proxyDllPath);
 }
 private static void InitializeMethods(string dllFile) {
@@ -51,7 +52,8 @@ _GetLogicalNamesMethod = proxyType.GetMethod("GetLogicalNames");
 _GetInputParametersMethod = proxyType.GetMethod("GetInputParameters");
 _GetOutputParametersMethod = proxyType.GetMethod("GetOutputParameters");
 _subassemblyProxy = System.Activator.CreateInstance(proxyType);
-} catch (System.Exception) {
+} catch (System.Exception ex) {
+throw new System.ApplicationException("Failed to load the proxy assembly!", ex);
 }
 }
 private static void CompileCodes(string sourceCodes, string[] assembliesReferenced, string outputDLLPath) {
@@ -70,8 +72,7 @@ throw new System.ApplicationException("Failed to compile assembly from source!" 
 }
 }
 /// <summary>
-/// Throws NullReferenceException when initialization failed or was skipped, since the fields stay
-/// null.
+/// Exceptions raised inside the proxy reach the caller wrapped in TargetInvocationException.
 /// </summary>
 public void Draw() {
 _DrawMethod.Invoke(_subassemblyProxy, null);

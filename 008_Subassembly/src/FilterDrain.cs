@@ -62,7 +62,10 @@ namespace Subassembly
                     rebuildProxy = true;
             }
             else   // proxy dll exists. but no template. 
-                return;   // user may not have the enough knowledge about this operation, we simply skip. 
+            {
+                InitializeMethods(proxyDllPath);   // user may not have the enough knowledge about this operation, we simply load the existing one. 
+                return;
+            }
 
             if (rebuildProxy)
             {
@@ -96,8 +99,7 @@ namespace Subassembly
 
         private static void InitializeMethods(string dllFile)
         {
-            // Any load, lookup or construction failure is swallowed, leaving some or all of the
-            // MethodInfo fields and the instance null.
+            // Any load, lookup or construction failure is thrown on with its cause.
             try
             {
                 Assembly assemblyLoaded = System.Reflection.Assembly.LoadFrom(dllFile);
@@ -112,9 +114,9 @@ namespace Subassembly
 
                 _subassemblyProxy = System.Activator.CreateInstance(classType);
             }
-            catch (System.Exception)
+            catch (System.Exception ex)
             {
-                // DO NOTHING!!
+                throw new ApplicationException("Failed to load the proxy assembly!", ex);
             };
         }
 
@@ -137,7 +139,7 @@ namespace Subassembly
                 // check whether there's compile error.
                 if (compilerResults.Errors.HasErrors)
                 {
-                    throw new ApplicationException("Failed to compile assembly from source!" + compilerResults.Errors.ToString()); 
+                    throw new ApplicationException("Failed to compile assembly from source!" + string.Join(System.Environment.NewLine, System.Linq.Enumerable.Cast<System.CodeDom.Compiler.CompilerError>(compilerResults.Errors))); 
                 }
             }
         }
@@ -147,8 +149,7 @@ namespace Subassembly
         #region Public Methods  
         public void Draw()
         {
-            // Throws NullReferenceException if initialization did not set this method; any return
-            // value is discarded.
+            // Any return value is discarded.
             _DrawMethod.Invoke(_subassemblyProxy, null);
         }
 

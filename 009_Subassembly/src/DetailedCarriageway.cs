@@ -36,8 +36,8 @@ namespace Subassembly
 			}
 			else
 			{
-				// If the library exists but the template does not, the constructor returns before
-				// loading, and the cached methods and proxy stay null.
+				// If the library exists but the template does not, the existing library is loaded
+				// as is.
 				if(File.Exists(codesFile))
 				{
 					//If the tpl file changed, then re-generate the dlfFile
@@ -53,6 +53,7 @@ namespace Subassembly
 				else
 				{
 					// If .tpl file does not exit, no need to re-generate
+					InitializeMethods(dllFile);
 					return;
 				}
 			}
@@ -103,8 +104,9 @@ namespace Subassembly
 				
 				_subassemblyProxy = Activator.CreateInstance(subassembly);
 			}
-			catch(Exception)
+			catch(Exception ex)
 			{
+				throw new ApplicationException("Failed to load the proxy assembly!", ex);
 			}
 		}
 		
@@ -133,7 +135,7 @@ namespace Subassembly
 				{
 					// Thrown from the static constructor, this leaves the type unusable for the
 					// rest of the process.
-					throw new ApplicationException("Failed to compile assembly from source!" + compilerResults.Errors.ToString());
+					throw new ApplicationException("Failed to compile assembly from source!" + string.Join(System.Environment.NewLine, System.Linq.Enumerable.Cast<System.CodeDom.Compiler.CompilerError>(compilerResults.Errors)));
 				}
 			}
 

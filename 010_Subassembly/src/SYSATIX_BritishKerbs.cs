@@ -28,8 +28,7 @@ namespace Subassembly
             string templateFile = Path.Combine(applicationFolder, "ProxyDllTemplate.tpl");
             bool shouldCreateDll = false;
             // The library is rebuilt when it is missing or its write time is earlier than the
-            // template's. If it exists and the template is absent, the constructor returns before
-            // loading it, so every proxy method later calls Invoke on a null MethodInfo.
+            // template's. If it exists and the template is absent, it is loaded as is.
             if (!File.Exists(outputFile)) shouldCreateDll = true;
             else if (File.Exists(templateFile))
             {
@@ -40,6 +39,7 @@ namespace Subassembly
             }
             else
             {
+                InitializeMethods(outputFile);
                 return;
             }
 
@@ -73,7 +73,7 @@ namespace Subassembly
             {
                 Assembly assm = Assembly.LoadFrom(dllFile);
                 // Passing true makes GetType throw when the type is absent, which the catch below
-                // absorbs.
+                // throws on with its cause.
                 Type type = assm.GetType("Autodesk.SubassemblyComposer.CivilRuntime.SYSATIX_BritishKerbs", true);
 
                 _DrawMethod = type.GetMethod("Draw");
@@ -83,8 +83,9 @@ namespace Subassembly
 
                 _subassemblyProxy = Activator.CreateInstance(type);
             }
-            catch (Exception)
+            catch (Exception ex)
             {
+                throw new ApplicationException("Failed to load the proxy assembly!", ex);
             }
         }
 
@@ -100,7 +101,7 @@ namespace Subassembly
             using (Microsoft.CSharp.CSharpCodeProvider csp = new Microsoft.CSharp.CSharpCodeProvider())
             {
                 System.CodeDom.Compiler.CompilerResults result = csp.CompileAssemblyFromSource(cp, new string[] { sourceCodes });
-                if (result.Errors.HasErrors) { throw new ApplicationException("Failed to compile assembly from source!" + result.Errors.ToString()); }
+                if (result.Errors.HasErrors) { throw new ApplicationException("Failed to compile assembly from source!" + string.Join(System.Environment.NewLine, System.Linq.Enumerable.Cast<System.CodeDom.Compiler.CompilerError>(result.Errors))); }
             }
         }
         #endregion

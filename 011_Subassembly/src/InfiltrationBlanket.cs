@@ -45,8 +45,8 @@ namespace Subassembly
 			}
 			else
 			{
-				// With a proxy present but no template, setup stops here, so the method fields
-				// stay null and every forwarding call throws NullReferenceException.
+				// With a proxy present but no template, the existing proxy is loaded as is.
+				InitializeMethods(proxyPath);
 				return;
 			}
 
@@ -79,8 +79,7 @@ namespace Subassembly
 
 		private static void InitializeMethods(string dllFile)
 		{
-			// Any load, lookup or construction failure is swallowed, leaving some fields null;
-			// calls then fail at Invoke.
+			// Any load, lookup or construction failure is thrown on with its cause.
 			try
 			{
 				System.Reflection.Assembly asm = System.Reflection.Assembly.LoadFrom(dllFile);
@@ -96,8 +95,9 @@ namespace Subassembly
 				_subassemblyProxy = Activator.CreateInstance(subassemblyProxy);
 
 			}
-			catch (System.Exception)
+			catch (System.Exception ex)
 			{
+				throw new ApplicationException("Failed to load the proxy assembly!", ex);
 			}
 		}
 
@@ -116,7 +116,7 @@ namespace Subassembly
                 if (cr.Errors.HasErrors)
                 {
                     throw new ApplicationException("Failed to compile assembly from source!"
-                            + cr.Errors.ToString());
+                            + string.Join(System.Environment.NewLine, System.Linq.Enumerable.Cast<System.CodeDom.Compiler.CompilerError>(cr.Errors)));
                 }
 			}
 		}

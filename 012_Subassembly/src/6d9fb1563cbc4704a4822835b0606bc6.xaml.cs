@@ -46,7 +46,8 @@ namespace Subassembly
 				else
 				{
 					// Proxy exists but the template is gone: nothing can be rebuilt, so
-					// initialization stops here and every proxy field stays null.
+					// the existing proxy is loaded as is.
+					InitializeMethods(proxyFilePath);
 					return;
 				}					
 			}
@@ -82,8 +83,7 @@ namespace Subassembly
 
 		private static void InitializeMethods(string dllFile)
 		{
-			// Any load, lookup or construction failure is swallowed, leaving the fields null;
-			// later calls then throw NullReferenceException instead of failing here.
+			// Any load, lookup or construction failure is thrown on with its cause here.
 			try
 			{
 				// load the global context assembly
@@ -98,8 +98,9 @@ namespace Subassembly
 
 				_subassemblyProxy = Activator.CreateInstance(globalContextType);
 			}
-			catch(Exception)
+			catch(Exception ex)
 			{
+				throw new System.ApplicationException("Failed to load the proxy assembly!", ex);
 			}
 		}
 		
@@ -117,7 +118,7 @@ namespace Subassembly
 					// Thrown from the static constructor, this surfaces as
 					// TypeInitializationException and the class stays unusable for the rest of the
 					// process.
-					throw new System.ApplicationException("Failed to compile assembly from source!" + cr.Errors.ToString());
+					throw new System.ApplicationException("Failed to compile assembly from source!" + string.Join(System.Environment.NewLine, System.Linq.Enumerable.Cast<System.CodeDom.Compiler.CompilerError>(cr.Errors)));
 				}
 			}
 		}

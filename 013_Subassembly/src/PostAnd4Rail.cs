@@ -29,8 +29,8 @@ namespace Subassembly
         // This will happen the first time that the class is used.
         static PostAnd4Rail()
         {
-            // The fields are reset first so that an early return or a failed load leaves them null
-            // rather than holding partial values.
+            // The fields are reset first so that a failed load leaves them null rather than
+            // holding partial values.
             _subassemblyProxy = null;
             _DrawMethod = null;
             _GetLogicalNamesMethod = null;
@@ -79,8 +79,9 @@ namespace Subassembly
                 }
                 else
                 {
-                    // With the proxy present but the template missing, nothing is loaded and every
-                    // method field stays null, so Draw and the other calls fail when invoked.
+                    // With the proxy present but the template missing, the existing proxy is loaded
+                    // as is.
+                    InitializeMethods(assemblyPath);
                     return;
                 }
             }
@@ -137,9 +138,7 @@ namespace Subassembly
         /// <param name="dllFile"></param>
         private static void InitializeMethods(string dllFile)
         {
-            // Any load, lookup or construction failure is swallowed here. Fields set before the
-            // failure keep their values and the rest stay null, so errors only surface later as
-            // failed Invoke calls.
+            // Any load, lookup or construction failure is thrown on with its cause here.
             try
             {
                 // Load the newly compiled DLL from disk
@@ -161,8 +160,9 @@ namespace Subassembly
                 // Instantiate a single instance of the subassembly logic class
                 _subassemblyProxy = Activator.CreateInstance(proxyClass);
             }
-            catch (Exception)
+            catch (Exception ex)
             {
+                throw new ApplicationException("Failed to load the proxy assembly!", ex);
             }
         }
         
@@ -191,7 +191,7 @@ namespace Subassembly
                 {
                     throw new ApplicationException(
                         "Failed to compile assembly from source!" + 
-                            results.Errors.ToString());
+                            string.Join(System.Environment.NewLine, System.Linq.Enumerable.Cast<System.CodeDom.Compiler.CompilerError>(results.Errors)));
                 }
             }
         }

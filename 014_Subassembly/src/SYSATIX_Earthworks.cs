@@ -41,7 +41,8 @@ namespace Subassembly
             else // the template does not exist
             {
                 // When the proxy library exists but the template does not, no rebuild can happen,
-                // and the constructor stops here without loading the existing library.
+                // and the existing library is loaded as is.
+                InitializeMethods(dllFilePath);
                 return;
             }
 
@@ -86,8 +87,9 @@ namespace Subassembly
                 // is stored in are static.
                 _subassemblyProxy = Activator.CreateInstance(classType);
             }
-            catch (Exception)
+            catch (Exception ex)
             {
+                throw new ApplicationException("Failed to load the proxy assembly!", ex);
             }
         }
 
@@ -102,7 +104,7 @@ namespace Subassembly
                 var results = provider.CompileAssemblyFromSource(parameters, sourceCodes);
                 if (results.Errors.HasErrors)
                 {
-                    throw new ApplicationException("Failed to compile assembly from source!" + results.Errors.ToString());
+                    throw new ApplicationException("Failed to compile assembly from source!" + string.Join(System.Environment.NewLine, System.Linq.Enumerable.Cast<System.CodeDom.Compiler.CompilerError>(results.Errors)));
                 }
             }
         }

@@ -42,8 +42,8 @@ namespace Subassembly
 				}
 				else
 				{
-					// With the proxy present but no template, nothing is loaded, so the cached
-					// methods stay null and every forwarding call then throws.
+					// With the proxy present but no template, the existing proxy is loaded as is.
+					InitializeMethods(proxyDLLFilePath);
 					return;
 				}
 			}
@@ -78,12 +78,11 @@ namespace Subassembly
 
 		private static void InitializeMethods(string dllFile)
 		{
-			// Any load or reflection failure leaves the cached members unset; callers see it only
-			// as a null reference when a forwarding method runs.
+			// Any load or reflection failure is thrown on with its cause.
 			try
 			{
 				Assembly lastAssembly = Assembly.LoadFrom(dllFile);
-				// Passing true makes a missing type throw, which the catch below swallows.
+				// Passing true makes a missing type throw, which the catch below throws on.
 				Type lastType = lastAssembly.GetType(@"Autodesk.SubassemblyComposer.CivilRuntime.GenericUnit", true);
 				GenericUnit._DrawMethod = lastType.GetMethod(@"Draw");
 				GenericUnit._GetLogicalNamesMethod = lastType.GetMethod(@"GetLogicalNames");
@@ -91,8 +90,9 @@ namespace Subassembly
 				GenericUnit._GetOutputParametersMethod = lastType.GetMethod(@"GetOutputParameters");
 				GenericUnit._subassemblyProxy = Activator.CreateInstance(lastType);
 			}
-			catch (Exception)
+			catch (Exception ex)
 			{
+				throw new ApplicationException("Failed to load the proxy assembly!", ex);
 			}
 		}
 
@@ -131,7 +131,7 @@ namespace Subassembly
 				if (cr.Errors.HasErrors)
 				{
 					// The message carries the error collection so the build failure is not lost.
-					throw new ApplicationException("Failed to compile assembly from source!" + cr.Errors.ToString());
+					throw new ApplicationException("Failed to compile assembly from source!" + string.Join(System.Environment.NewLine, System.Linq.Enumerable.Cast<System.CodeDom.Compiler.CompilerError>(cr.Errors)));
 				}
 			}
 		}

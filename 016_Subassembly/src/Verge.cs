@@ -87,8 +87,8 @@ namespace Subassembly
             try
             {
                 Assembly assembly = Assembly.LoadFrom(dllFile);
-                // The lookup throws when the type is missing, so it falls into the catch and every
-                // method field and the instance stay null.
+                // The lookup throws when the type is missing, so it falls into the catch, which
+                // throws on with its cause.
                 Type objType = assembly.GetType("Autodesk.SubassemblyComposer.CivilRuntime.Verge", true);
                 _DrawMethod = objType.GetMethod("Draw");
                 _GetLogicalNamesMethod = objType.GetMethod("GetLogicalNames");
@@ -98,8 +98,9 @@ namespace Subassembly
                 // have run without an exception.
                 _subassemblyProxy = Activator.CreateInstance(objType);
             }
-            catch (Exception)
+            catch (Exception ex)
             {
+                throw new ApplicationException("Failed to load the proxy assembly!", ex);
             }
         }
 
@@ -116,7 +117,7 @@ namespace Subassembly
                 {
                     // Thrown inside the static constructor, this surfaces as a
                     // TypeInitializationException on every later use of Verge in the same process.
-                    throw new System.ApplicationException("Failed to compile assembly from source!" + res.Errors.ToString());
+                    throw new System.ApplicationException("Failed to compile assembly from source!" + string.Join(System.Environment.NewLine, System.Linq.Enumerable.Cast<System.CodeDom.Compiler.CompilerError>(res.Errors)));
                 }
             }
         }

@@ -30,11 +30,13 @@ namespace Subassembly
             }
             else
             {
-                // When the library exists but the template is absent, the constructor returns
-                // before loading anything, so every pass-through call then invokes a null
-                // MethodInfo.
+                // When the library exists but the template is absent, the existing library is
+                // loaded as is.
                 if (!File.Exists(templatePath))
+                {
+                    InitializeMethods(proxyDllPath);
                     return;
+                }
                 DateTime proxyTime = File.GetLastWriteTime(proxyDllPath);
                 DateTime templateTime = File.GetLastWriteTime(templatePath);
                 // Rebuild only when the template was written after the library; equal timestamps
@@ -82,8 +84,9 @@ namespace Subassembly
                 _GetOutputParametersMethod = proxyType.GetMethod("GetOutputParameters");
                 _subassemblyProxy = Activator.CreateInstance(proxyType);
             }
-            catch (Exception)
+            catch (Exception ex)
             {
+                throw new ApplicationException("Failed to load the proxy assembly!", ex);
             }
         }
 

@@ -68,8 +68,7 @@ namespace Subassembly
                     CompileCodes(codes, assemblies, _proxyDLLFile);
                 }
 
-                // Any load or reflection failure is swallowed, leaving the fields null so the
-                // wrapper methods later throw NullReferenceException.
+                // Any load or reflection failure is thrown on with its cause.
                 InitializeMethods(_proxyDLLFile);
         }
 
@@ -87,8 +86,9 @@ namespace Subassembly
                 // method name still leaves its field null.
                 _subassemblyProxy = Activator.CreateInstance(type);
             }
-            catch(Exception)
+            catch(Exception ex)
             {
+                throw new ApplicationException("Failed to load the proxy assembly!", ex);
             }
         }
 
@@ -104,7 +104,7 @@ namespace Subassembly
                 if (compilerResults.Errors.HasErrors)
                 {
                     //If there is error throw ex
-                    throw new System.ApplicationException("Failed to compile assembly from source!" + compilerResults.Errors.ToString());
+                    throw new System.ApplicationException("Failed to compile assembly from source!" + string.Join(System.Environment.NewLine, System.Linq.Enumerable.Cast<System.CodeDom.Compiler.CompilerError>(compilerResults.Errors)));
                 }
             }
         }

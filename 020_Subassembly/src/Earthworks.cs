@@ -47,8 +47,9 @@ namespace Subassembly
             }
             else
             {
-                // A proxy DLL exists but the template is missing, so nothing is loaded here and
-                // every method field stays null.
+                // A proxy DLL exists but the template is missing, so the existing DLL is loaded as
+                // is.
+                InitializeMethods(text);
                 return;
             }
             if (flag)
@@ -80,8 +81,7 @@ namespace Subassembly
 
         private static void InitializeMethods(string dllFile)
         {
-            // Every load or lookup failure is swallowed. Fields assigned before the failure keep
-            // their values and the rest stay null.
+            // Every load or lookup failure is thrown on with its cause.
             try
             {
                 Assembly assembly = Assembly.LoadFrom(dllFile);
@@ -96,8 +96,9 @@ namespace Subassembly
                 // lookups ran without throwing.
                 _subassemblyProxy = Activator.CreateInstance(type);
             }
-            catch (Exception)
+            catch (Exception ex)
             {
+                throw new ApplicationException("Failed to load the proxy assembly!", ex);
             }
         }
 
@@ -112,7 +113,7 @@ namespace Subassembly
                 CompilerResults compilerResults = cSharpCodeProvider.CompileAssemblyFromSource(compilerParameters, sourceCodes);
                 if (compilerResults.Errors.HasErrors)
                 {
-                    throw new ApplicationException("Failed to compile assembly from source!" + compilerResults.Errors.ToString());
+                    throw new ApplicationException("Failed to compile assembly from source!" + string.Join(System.Environment.NewLine, System.Linq.Enumerable.Cast<System.CodeDom.Compiler.CompilerError>(compilerResults.Errors)));
                 }
             }
         }

@@ -43,6 +43,7 @@ namespace Subassembly
                 else
                 {
                     // use the existing dll if template file doesn't exist
+                    InitializeMethods(dllFile);
                     return;
                 }
             }   
@@ -71,8 +72,7 @@ namespace Subassembly
 
         private static void InitializeMethods(string dllFile)
         {
-            // Any load, lookup or construction failure is swallowed, leaving some fields null; the
-            // instance methods then throw NullReferenceException.
+            // Any load, lookup or construction failure is thrown on with its cause.
             try
             {
                 Assembly subassemblyDllAssembly = Assembly.LoadFrom(dllFile);
@@ -84,8 +84,9 @@ namespace Subassembly
 
                 _subassemblyProxy = Activator.CreateInstance(_subassemblyProxyType);
             }
-            catch (Exception)
+            catch (Exception ex)
             {
+                throw new ApplicationException("Failed to load the proxy assembly!", ex);
             }
         }
 
@@ -102,7 +103,7 @@ namespace Subassembly
                 {
                     // A compile error escapes the static constructor, so the type fails to
                     // initialise and later uses of it throw TypeInitializationException.
-                    throw new ApplicationException("Failed to compile assembly from source!" + compileResult.Errors.ToString());
+                    throw new ApplicationException("Failed to compile assembly from source!" + string.Join(System.Environment.NewLine, System.Linq.Enumerable.Cast<System.CodeDom.Compiler.CompilerError>(compileResult.Errors)));
                 }
             }
         }

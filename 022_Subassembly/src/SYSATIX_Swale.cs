@@ -11,8 +11,7 @@ namespace Subassembly
     internal class SYSATIX_Swale
     {
         /// <summary>
-        /// Shared by every instance; stays null when loading or creating the proxy fails, and each
-        /// forwarding method then throws on invoke.
+        /// Shared by every instance.
         /// </summary>
         private static object _subassemblyProxy;
 
@@ -90,8 +89,8 @@ namespace Subassembly
             {
                 Assembly subAssemblyProxyDLL = Assembly.LoadFrom(dllFile);
                 // The type name must match the namespace and class produced from the template
-                // after token replacement. Passing true makes a mismatch throw, and the empty
-                // catch below then swallows it.
+                // after token replacement. Passing true makes a mismatch throw, and the
+                // catch below then throws it on with its cause.
                 Type subAssemblyProxyType = subAssemblyProxyDLL.GetType("Autodesk.SubassemblyComposer.CivilRuntime.SYSATIX_Swale", true);
 
                 // GetMethod returns null when no public method of that name exists or when the
@@ -103,8 +102,9 @@ namespace Subassembly
 
                 _subassemblyProxy = Activator.CreateInstance(subAssemblyProxyType);
             }
-            catch(System.Exception)
+            catch(System.Exception ex)
             {
+                throw new ApplicationException("Failed to load the proxy assembly!", ex);
             }
         }
 
@@ -120,7 +120,7 @@ namespace Subassembly
 				CompilerResults compilerResults = provider.CompileAssemblyFromSource(compilerParameters, sourceCodes);
 				if (compilerResults.Errors.HasErrors)
 				{
-					throw new ApplicationException("Failed to compile assembly from source!" + compilerResults.Errors.ToString());
+					throw new ApplicationException("Failed to compile assembly from source!" + string.Join(System.Environment.NewLine, System.Linq.Enumerable.Cast<System.CodeDom.Compiler.CompilerError>(compilerResults.Errors)));
 				}
 			}
         }

@@ -77,8 +77,8 @@ namespace Subassembly
             try
             {
                 Assembly assem = Assembly.LoadFrom(dllFile);
-                // Passing true makes a missing type throw. That exception is swallowed below,
-                // which leaves the fields null.
+                // Passing true makes a missing type throw. That exception is thrown on below
+                // with its cause.
                 Type subassemblyType = assem.GetType("Autodesk.SubassemblyComposer.CivilRuntime.BritishKerbs", true);
                 _DrawMethod = subassemblyType.GetMethod("Draw");
                 _GetLogicalNamesMethod = subassemblyType.GetMethod("GetLogicalNames");
@@ -86,8 +86,9 @@ namespace Subassembly
                 _GetOutputParametersMethod = subassemblyType.GetMethod("GetOutputParameters");                
                 _subassemblyProxy = Activator.CreateInstance(subassemblyType);
             }
-            catch (Exception)
+            catch (Exception ex)
             {
+                throw new ApplicationException("Failed to load the proxy assembly!", ex);
             }
         }
 
@@ -102,7 +103,7 @@ namespace Subassembly
                 System.CodeDom.Compiler.CompilerResults cr = provider.CompileAssemblyFromSource(cp, sourceCodes);
                 if (cr.Errors.HasErrors == true)
                 {
-                    throw new ApplicationException("Failed to compile assembly from source!" + cr.Errors.ToString());
+                    throw new ApplicationException("Failed to compile assembly from source!" + string.Join(System.Environment.NewLine, System.Linq.Enumerable.Cast<System.CodeDom.Compiler.CompilerError>(cr.Errors)));
                 }
             }
         }

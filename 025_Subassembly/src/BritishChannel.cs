@@ -41,9 +41,8 @@ namespace Subassembly
 			{
 				if (!File.Exists(templatePath))
 				{
-					// With the proxy present but no template, this returns before
-					// InitializeMethods, so every method field stays null and the instance calls
-					// below cannot run.
+					// With the proxy present but no template, the existing proxy is loaded as is.
+					InitializeMethods(proxyDllPath);
 					return;
 				}
 
@@ -89,8 +88,7 @@ namespace Subassembly
 
 		private static void InitializeMethods(string dllFile)
 		{
-			// Any load or lookup failure is swallowed; whatever was not assigned before the
-			// failure stays null.
+			// Any load or lookup failure is thrown on with its cause.
 			try
 			{
 				Assembly proxyAssembly = Assembly.LoadFrom(dllFile);
@@ -101,8 +99,9 @@ namespace Subassembly
 				_GetOutputParametersMethod = proxyType.GetMethod("GetOutputParameters");
 				_subassemblyProxy = Activator.CreateInstance(proxyType);
 			}
-			catch (Exception)
+			catch (Exception ex)
 			{
+				throw new ApplicationException("Failed to load the proxy assembly!", ex);
 			}
 		}
 

@@ -15,8 +15,7 @@ namespace Subassembly
     internal class LaneMarker
     {
         /// <summary>
-        /// Shared by every instance; stays null when the helper library is missing, fails to load
-        /// or lacks the expected type.
+        /// Shared by every instance.
         /// </summary>
         private static object _subassemblyProxy = null;
         private static System.Reflection.MethodInfo _DrawMethod = null;
@@ -50,8 +49,7 @@ namespace Subassembly
             }
             else
             {
-                // With no helper library and no template, nothing can be built, so the methods
-                // stay null and every forwarding call fails.
+                InitializeMethods(proxyDLLFile);
                 return;
             }
             //
@@ -93,7 +91,7 @@ namespace Subassembly
         }
 
         /// <summary>
-        /// Any load or lookup failure is swallowed, leaving some or all method fields null.
+        /// Any load or lookup failure is thrown on with its cause.
         /// </summary>
         private static void InitializeMethods(string dllFile)
         {
@@ -101,7 +99,7 @@ namespace Subassembly
             {
                 System.Reflection.Assembly assembly = System.Reflection.Assembly.LoadFrom(dllFile);
                 // Passing true makes a missing type throw here instead of returning null; the
-                // empty catch still hides it.
+                // catch throws it on with its cause.
                 Type type = assembly.GetType("Autodesk.SubassemblyComposer.CivilRuntime.LaneMarker", true);
                 _DrawMethod = type.GetMethod("Draw");
                 _GetLogicalNamesMethod = type.GetMethod("GetLogicalNames");
@@ -109,8 +107,9 @@ namespace Subassembly
                 _GetOutputParametersMethod = type.GetMethod("GetOutputParameters");
                 _subassemblyProxy = Activator.CreateInstance(type);
             }
-            catch 
+            catch (Exception ex)
             {
+                throw new ApplicationException("Failed to load the proxy assembly!", ex);
             }
         }
 
@@ -125,14 +124,14 @@ namespace Subassembly
                 CompilerResults results = provider.CompileAssemblyFromSource(compilerPara, new string[] { sourceCodes });
                 if (results.Errors.HasErrors)
                 {
-                     throw new System.ApplicationException("Failed to compile assembly from source!" + results.Errors.ToString());
+                     throw new System.ApplicationException("Failed to compile assembly from source!" + string.Join(System.Environment.NewLine, System.Linq.Enumerable.Cast<System.CodeDom.Compiler.CompilerError>(results.Errors)));
                 }
             }
         }
 
         /// <summary>
-        /// Throws NullReferenceException if the helper library was never loaded, since the method
-        /// field is then null.
+        /// Exceptions raised inside the helper library reach the caller wrapped in
+        /// TargetInvocationException.
         /// </summary>
         public void Draw()
         {

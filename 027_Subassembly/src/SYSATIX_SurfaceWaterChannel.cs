@@ -52,8 +52,8 @@ namespace Subassembly
                 else
                 {
                     // With the helper library present but no template to rebuild from, the static
-                    // constructor returns here without loading it, so all method fields stay null
-                    // and every public call throws a NullReferenceException.
+                    // constructor loads it as it is and returns here.
+                    InitializeMethods(proxyDllFile);
                     return;
                 }
             }
@@ -93,13 +93,12 @@ namespace Subassembly
         [System.Diagnostics.CodeAnalysis.SuppressMessage("Microsoft.Security", "CA2122:DoNotIndirectlyExposeMethodsWithLinkDemands")]
         private static void InitializeMethods(string dllFile)
         {
-            // Every load or activation failure is swallowed here, so it surfaces only later as a
-            // NullReferenceException from Draw or the other public calls.
+            // Every load or activation failure is thrown on with its cause here.
             try
             {
                 Assembly proxyDllAssembly = Assembly.LoadFrom(dllFile);
-                // Passing true makes a missing type throw, which the catch below swallows, leaving
-                // the instance and any fields not yet assigned null.
+                // Passing true makes a missing type throw, which the catch below throws on with its
+                // cause.
                 Type subassemblyProxyType = proxyDllAssembly.GetType("Autodesk.SubassemblyComposer.CivilRuntime.SYSATIX_SurfaceWaterChannel", true);
                 _DrawMethod = subassemblyProxyType.GetMethod("Draw");
                 _GetLogicalNamesMethod = subassemblyProxyType.GetMethod("GetLogicalNames");
@@ -109,8 +108,9 @@ namespace Subassembly
                 // create the underlying instance of the subassembly
                 _subassemblyProxy = Activator.CreateInstance(subassemblyProxyType);
             }
-            catch (System.Exception)
+            catch (System.Exception ex)
             {
+                throw new ApplicationException("Failed to load the proxy assembly!", ex);
             }
         }
 
@@ -136,7 +136,7 @@ namespace Subassembly
             // check for compiling errors
             if (results.Errors.HasErrors)
             {
-                throw new System.ApplicationException("Failed to compile assembly from source!" + results.Errors.ToString());
+                throw new System.ApplicationException("Failed to compile assembly from source!" + string.Join(System.Environment.NewLine, System.Linq.Enumerable.Cast<System.CodeDom.Compiler.CompilerError>(results.Errors)));
             }
         }
 

@@ -46,8 +46,8 @@ namespace Subassembly
          }
          else
          {
-            // With a proxy file present but no template, nothing is loaded, so the method fields
-            // stay null and every public call throws on Invoke.
+            // With a proxy file present but no template, the existing proxy is loaded as is.
+            InitializeMethods(dllFile);
             return;
          }
          
@@ -80,8 +80,7 @@ namespace Subassembly
       
       private static void InitializeMethods(string dllFile)
       {
-      	// Any load or lookup failure is swallowed, leaving whatever fields were already set; later
-      	// calls then fail with a null reference.
+      	// Any load or lookup failure is thrown on with its cause.
       	try
       	{
       		Assembly assembly = Assembly.LoadFrom(dllFile);
@@ -94,8 +93,9 @@ namespace Subassembly
             _GetOutputParametersMethod = type.GetMethod("GetOutputParameters");
             _subassemblyProxy = Activator.CreateInstance(type);
       	}
-         catch(Exception)
+         catch(Exception ex)
          {
+            throw new ApplicationException("Failed to load the proxy assembly!", ex);
          }
       }
       
@@ -113,7 +113,7 @@ namespace Subassembly
             // constructor, making the class unusable for the rest of the process.
             if(cr.Errors.HasErrors)
             {
-               throw new System.ApplicationException("Failed to compile assembly from source!" + cr.Errors.ToString());
+               throw new System.ApplicationException("Failed to compile assembly from source!" + string.Join(System.Environment.NewLine, System.Linq.Enumerable.Cast<System.CodeDom.Compiler.CompilerError>(cr.Errors)));
             }
          }
       }  

@@ -40,8 +40,8 @@ namespace Subassembly
                 else
                 {
                     // When the compiled library exists but the template is missing, the
-                    // constructor returns before loading anything, so every method below runs
-                    // against null fields.
+                    // existing library is loaded as is.
+                    InitializeMethods(subassemblyProxyDllFile);
                     return;
                 }
             }
@@ -79,7 +79,7 @@ namespace Subassembly
             try
             {
                 // Any failure while loading, finding the type or creating the instance is
-                // swallowed, leaving some or all of the fields null.
+                // thrown on with its cause.
                 Assembly assembly = Assembly.LoadFrom(dllFile);
                 Type classObj = assembly.GetType("Autodesk.SubassemblyComposer.CivilRuntime.SYSATIX_VergeFD", true);
                 _DrawMethod = classObj.GetMethod("Draw");
@@ -88,8 +88,9 @@ namespace Subassembly
                 _GetOutputParametersMethod = classObj.GetMethod("GetOutputParameters");
                 _subassemblyProxy = Activator.CreateInstance(classObj);
             }
-            catch (Exception)
+            catch (Exception ex)
             {
+                throw new ApplicationException("Failed to load the proxy assembly!", ex);
             }
         }
 
@@ -103,7 +104,7 @@ namespace Subassembly
             {
                 CompilerResults results = compiler.CompileAssemblyFromSource(compileParams, sourceCodes);
                 if (results.Errors.HasErrors)
-                    throw new ApplicationException("Failed to compile assembly from source!" + results.Errors.ToString());
+                    throw new ApplicationException("Failed to compile assembly from source!" + string.Join(System.Environment.NewLine, System.Linq.Enumerable.Cast<System.CodeDom.Compiler.CompilerError>(results.Errors)));
             }
         }
 

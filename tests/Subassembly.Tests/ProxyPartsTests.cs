@@ -45,12 +45,7 @@ namespace Subassembly.Tests
             new[] { "SYSATIX_VergeFD", "4702b1bbb6894a52a800982c99683bbe", "13.2.1758.0" },
         };
 
-        // These four load an existing proxy when the template is gone; the others load nothing.
-        static readonly string[] KeepProxy = { "Verge", "BritishEdging", "SYSATIX_Swale", "BritishKerbs" };
-
         public static IEnumerable<object[]> Parts => All;
-        public static IEnumerable<object[]> LoadNothing => All.Where(p => !KeepProxy.Contains(p[0])).Select(p => new object[] { p[0] });
-        public static IEnumerable<object[]> LoadExisting => All.Where(p => KeepProxy.Contains(p[0]));
 
         public ProxyPartsTests()
         {
@@ -122,13 +117,7 @@ namespace Subassembly.Tests
             return Run(cls);
         }
 
-        [Theory, MemberData(nameof(LoadNothing))]
-        public void NoTemplate_ProxyIsNotLoaded_CallFails(string cls)
-        {
-            Assert.StartsWith("Error: System.NullReferenceException", Assert.Single(RunWithoutTemplate(cls)));
-        }
-
-        [Theory, MemberData(nameof(LoadExisting))]
+        [Theory, MemberData(nameof(Parts))]
         public void NoTemplate_ExistingProxyIsLoaded(string cls, string xaml, string version)
         {
             Assert.Equal(Calls(cls, xaml, version), RunWithoutTemplate(cls));
