@@ -25,7 +25,7 @@ namespace C3DBritishSubassembly
                 // Returns the hit on the first segment in point order, which need not be the hit
                 // nearest the ray's origin.
                 Point2d[] ret = ((LinearEntity2d)r).IntersectWith((LinearEntity2d)ls);
-                if (ret.Length > 0)
+                if (ret != null && ret.Length > 0)
                 {
                     return ret[0];
                 }
@@ -49,7 +49,7 @@ namespace C3DBritishSubassembly
                 // Returns only the intersections with the first segment that is hit, not all of
                 // them.
                 Point2d[] ret = ((LinearEntity2d)ls).IntersectWith((LinearEntity2d)tarLine);
-                if (ret.Length > 0)
+                if (ret != null && ret.Length > 0)
                 {
                     return ret;
                 }
