@@ -32,7 +32,7 @@ Public Class UC_FeaturLineReport
             If GetBaseObjects() Then
                 ' The panel reaches the drawing outside a command, so the document is locked for
                 ' the transaction and released after it.
-                Dim AcadLock As DocumentLock = AcadDoc.LockDocument
+                Using AcadLock As DocumentLock = AcadDoc.LockDocument
                 Using AcTrans As Transaction = Autodesk.AutoCAD.ApplicationServices.Core.Application. _
               DocumentManager.MdiActiveDocument.TransactionManager.StartTransaction
                     Dim idc As ObjectIdCollection = CivilDoc.GetSiteIds
@@ -41,7 +41,7 @@ Public Class UC_FeaturLineReport
                         Cbo_Site.Items.Add(OSite.Name)
                     Next
                 End Using
-                AcadLock.Dispose()
+                End Using
             End If
 
         Catch ex As System.Exception
@@ -62,10 +62,10 @@ Public Class UC_FeaturLineReport
 
             ' StreamWriter replaces an existing file of that name. It is opened before the drawing
             ' is read.
-            Dim t_writer As New StreamWriter(TXT_ReportName.Text)
+            Using t_writer As New StreamWriter(TXT_ReportName.Text)
 
             If GetBaseObjects() Then
-                Dim AcadLock As DocumentLock = AcadDoc.LockDocument
+                Using AcadLock As DocumentLock = AcadDoc.LockDocument
                 Using acTrans As Transaction = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager. _
                   MdiActiveDocument.TransactionManager.StartTransaction
                     'Finds all site objects in AutoCAD 
@@ -90,20 +90,22 @@ Public Class UC_FeaturLineReport
                                 If recSite.Name = arText(1) Then
                                     Exit For
                                 End If
+                                recSite = Nothing
                             Next
 
                             Dim fixidc As ObjectIdCollection
 
-                            fixidc = recSite.GetFeatureLineIds
-
+                            recFeatureLine = Nothing
                             If recSite IsNot Nothing Then
 
+                                fixidc = recSite.GetFeatureLineIds
                                 For Each objidf As ObjectId In fixidc
                                     recFeatureLine = acTrans.
                              GetObject(objidf, OpenMode.ForRead)
                                     ' If two feature lines in the site share a name, the first one
                                     ' found is reported.
                                     If recFeatureLine.Name = arText(0) Then Exit For
+                                    recFeatureLine = Nothing
                                 Next
 
                             End If
@@ -156,9 +158,9 @@ Public Class UC_FeaturLineReport
                              GetObject(ObjID, OpenMode.ForRead)
 
                                         t_writer.WriteLine(Math.Round(PolylineVertex3D. _
-                                  Position.X, 3) & "," & Math.Round(PolylineVertex3D. _
-                                  Position.Y, 3) & "," & Math.Round(PolylineVertex3D. _
-                                  Position.Z, 3))
+                                  Position.X, 3).ToString(System.Globalization.CultureInfo.InvariantCulture) & "," & Math.Round(PolylineVertex3D. _
+                                  Position.Y, 3).ToString(System.Globalization.CultureInfo.InvariantCulture) & "," & Math.Round(PolylineVertex3D. _
+                                  Position.Z, 3).ToString(System.Globalization.CultureInfo.InvariantCulture))
 
                                     Next
 
@@ -176,8 +178,8 @@ Public Class UC_FeaturLineReport
                                         Dim PolylineVertex2D As Point2d = pl.GetPoint2dAt(i)
 
                                         t_writer.WriteLine(Math.Round(PolylineVertex2D. _
-                                  X, 3) & "," & Math.Round(PolylineVertex2D. _
-                                  Y, 3) & ", 0.000")
+                                  X, 3).ToString(System.Globalization.CultureInfo.InvariantCulture) & "," & Math.Round(PolylineVertex2D. _
+                                  Y, 3).ToString(System.Globalization.CultureInfo.InvariantCulture) & ", 0.000")
 
                                     Next
 
@@ -201,9 +203,10 @@ Public Class UC_FeaturLineReport
 
                 End Using
 
-                AcadLock.Dispose()
+                End Using
 
             End If
+            End Using
 
             ' Opens the report in the program associated with its extension.
             If File.Exists(TXT_ReportName.Text) Then System.Diagnostics.Process.Start(TXT_ReportName.Text)
@@ -234,7 +237,7 @@ Public Class UC_FeaturLineReport
             LSV_FL.CheckBoxes = True
             LSV_FL.FullRowSelect = True
             If GetBaseObjects() Then
-                Dim AcadLock As DocumentLock = AcadDoc.LockDocument
+                Using AcadLock As DocumentLock = AcadDoc.LockDocument
                 Using AcTrans As Transaction = Autodesk.AutoCAD.ApplicationServices.Core.Application.
                     DocumentManager.MdiActiveDocument.TransactionManager.StartTransaction
                     Dim idc As ObjectIdCollection = CivilDoc.GetSiteIds
@@ -258,7 +261,7 @@ Public Class UC_FeaturLineReport
                     End If
 
                 End Using
-                AcadLock.Dispose()
+                End Using
             End If
         Catch ex As System.Exception
 
@@ -298,7 +301,7 @@ Public Class UC_FeaturLineReport
                 psr = AcadDoc.Editor.GetSelection()
 
 
-                Dim AcadLock As DocumentLock = AcadDoc.LockDocument
+                Using AcadLock As DocumentLock = AcadDoc.LockDocument
                 Using AcTrans As Transaction = Autodesk.AutoCAD.ApplicationServices.Core.Application.
                     DocumentManager.MdiActiveDocument.TransactionManager.StartTransaction
                     If psr.Status = PromptStatus.OK Then
@@ -350,9 +353,9 @@ Public Class UC_FeaturLineReport
                         Next
                     End If
                 End Using
-                AcadLock.Dispose()
+                End Using
             Catch ex As System.Exception
-
+                MsgBox(ex.Message)
             End Try
 
         End If

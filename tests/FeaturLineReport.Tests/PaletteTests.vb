@@ -64,13 +64,8 @@ Public Class PaletteTests
         Assert.Equal({"Kerb Left,Road North", "Kerb Right,Road North+", "Outline,Car Park+"}, Listed)
     End Sub
 
-    <Fact>
-    Public Sub CreateReportWritesTheCheckedLines()
+    Private Function CreateReport() As String
         Dim report As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName() & ".csv")
-        Sites.SelectedIndex = 1
-        Lines.Items(0).Checked = True
-        Lines.Items(1).Checked = True
-        Lines.Items.Add("Kerb Left,Road North")
         Palette.Controls("TXT_ReportName").Text = report
         ' The written report is then opened; where that fails (Mono opens no file that is not
         ' executable) the message box that says so is closed.
@@ -79,9 +74,39 @@ Public Class PaletteTests
         closer.Start()
         Raise("Button1_Click")
         closer.Stop()
+        Return report
+    End Function
+
+    <Fact>
+    Public Sub CreateReportWritesTheCheckedLines()
+        Sites.SelectedIndex = 1
+        Lines.Items(0).Checked = True
+        Lines.Items(1).Checked = True
+        Lines.Items.Add("Kerb Left,Road North")
         Assert.Equal({"Edge", "X, Y, Z", "", "300,400,5.5", "320.123,400,5.5", "320.123,425.5,5.75", "",
                       "Outline", "X, Y, Z", "", "290,390, 0.000", "330,390, 0.000", "330,430, 0.000", "",
-                      ""}, File.ReadAllLines(report))
+                      ""}, File.ReadAllLines(CreateReport()))
+    End Sub
+
+    <Fact>
+    Public Sub CreateReportWritesPointDecimalsWhereTheCultureUsesCommas()
+        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Sites.SelectedIndex = 1
+            Lines.Items(0).Checked = True
+            Assert.Equal({"Edge", "X, Y, Z", "", "300,400,5.5", "320.123,400,5.5", "320.123,425.5,5.75", "", ""},
+                         File.ReadAllLines(CreateReport()))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub CreateReportWithoutADrawingClosesTheFile()
+        Dim manager As DocumentCollection = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager
+        manager.MdiActiveDocument = Nothing
+        File.Open(CreateReport(), FileMode.Open, FileAccess.ReadWrite, FileShare.None).Dispose()
     End Sub
 
 End Class
