@@ -406,10 +406,11 @@ Public Class FrontEndGUI
             ' Any exception from a stage ends the remaining stages here. The progress meter is
             ' still stopped below.
             MsgBox("Something went wrong, the error was '" & ex.Message & "'. The layer conversion tool cannot continue", MsgBoxStyle.Critical, "Problem Encountered")
-        End Try
+        Finally
 
         pm.Stop()
         CType(pm, System.IDisposable).Dispose()
+        End Try
 
         ' The form is hidden rather than closed, so its checkbox states remain if it is shown
         ' again.
@@ -464,10 +465,8 @@ Public Class FrontEndGUI
 
                     For Each property1 In myPropInfo
                         Dim tvalue As Object = Nothing
-                        ' This is Exit Sub, not a skip of one property. The first name containing
-                        ' "Application" or "Document" ends the method, so later properties and
-                        ' later styles in this collection are not recorded.
-                        If property1.Name.Contains("Application") Or property1.Name.Contains("Document") Then Exit Sub
+                        ' A property whose name contains "Application" or "Document" is skipped.
+                        If property1.Name.Contains("Application") Or property1.Name.Contains("Document") Then Continue For
                         Try
                             ' A property returning Nothing makes the GetType call throw, and that
                             ' is recorded as "NULL".
@@ -532,7 +531,7 @@ Public Class FrontEndGUI
             If property1.PropertyType.ToString.Contains("Collection") Then
                 acaddoc.Editor.WriteMessage("Found collection: " & property1.Name & vbCrLf)
                 ListCollection(acaddoc, myType, property1, root, SL)
-            ElseIf property1.PropertyType.ToString.Contains("root") Then
+            ElseIf property1.PropertyType.ToString.Contains("Root") Then
                 Dim propertyvalue = myType.InvokeMember(property1.Name, Reflection.BindingFlags.GetProperty, Nothing, root, myParamList)
                 acaddoc.Editor.WriteMessage("do i ever get here ??? " & property1.Name & vbCrLf)
                 ' Exit For leaves the remaining properties of this root unvisited once any such

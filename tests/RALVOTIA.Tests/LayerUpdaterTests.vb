@@ -225,7 +225,7 @@ Public Class LayerUpdaterTests
             Dim styles As New System.Collections.ArrayList()
             Dim test = Output(Sub() form.ListRoot(doc, CivilApplication.ActiveDocument.Styles, styles))
             Assert.Contains("Found collection: SurfaceStyles", test)
-            Assert.Equal(2, styles.Count)
+            Assert.Equal(3, styles.Count)
             Assert.Contains("Style: Contours 5m", CType(styles(1), FrontEndGUI.StyleInfo).toString())
             Assert.Contains("Param: ContourInterval-5", CType(styles(1), FrontEndGUI.StyleInfo).toString())
         End Using
