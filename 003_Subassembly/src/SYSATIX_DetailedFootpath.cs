@@ -58,12 +58,8 @@ namespace Subassembly
                 subassemblyClass = subassemblyClass.Replace("%Version_Proxy%", "13.0.613.0"); // Set user selected version
 
                 // Provide minimal set of input data
-                string systemWindowsFOrms = "System.Windows.Forms.dll";
-                string msCSharpDll = "Microsoft.CSharp.dll";
-                string systemDll = "System.dll";
-
                 // The template has to compile against only these three references.
-                string[] assembliesReferenced = new string[] { systemWindowsFOrms, msCSharpDll, systemDll };
+                string[] assembliesReferenced = new string[] { "System.Windows.Forms.dll", "Microsoft.CSharp.dll", "System.dll" };
 
                 // The old DLL is removed before compiling. If compilation then fails, no proxy
                 // remains, so the next load takes the missing-DLL branch and compiles again.
@@ -83,10 +79,10 @@ namespace Subassembly
             try
             {
                 // Dynamically load exact version of the assembly proxy implements
-                System.Reflection.Assembly subassemblyAssebmly = System.Reflection.Assembly.LoadFrom(dllFile);
+                System.Reflection.Assembly subassemblyAssembly = System.Reflection.Assembly.LoadFrom(dllFile);
 
                 // Get the type to use
-                System.Type subassemblyType = subassemblyAssebmly.GetType("Autodesk.SubassemblyComposer.CivilRuntime.SYSATIX_DetailedFootpath", true);
+                System.Type subassemblyType = subassemblyAssembly.GetType("Autodesk.SubassemblyComposer.CivilRuntime.SYSATIX_DetailedFootpath", true);
 
                 // Get the methodInfos for each method
                 _DrawMethod = subassemblyType.GetMethod("Draw");

@@ -32,9 +32,9 @@ namespace Subassembly
             string exePath = Path.GetDirectoryName(Application.ExecutablePath);
             string templateFile = Path.Combine(exePath, "ProxyDllTemplate.tpl");
 
-            bool compiledProxyDll = false;
+            bool compileProxyDll = false;
             if (!File.Exists(dllFile))
-                compiledProxyDll = true;
+                compileProxyDll = true;
             else if (File.Exists(templateFile))
             {
                 DateTime dllDate = File.GetLastWriteTime(dllFile);
@@ -42,7 +42,7 @@ namespace Subassembly
                 // The library is rebuilt only when the template is newer than it; a library at
                 // least as new as the template is loaded as is.
                 if (dllDate < templateDate)
-                    compiledProxyDll = true;
+                    compileProxyDll = true;
             }
             else
             {
@@ -51,7 +51,7 @@ namespace Subassembly
                 return;
             }
 
-            if (compiledProxyDll)
+            if (compileProxyDll)
             {
                 string sourceCodes = File.ReadAllText(templateFile);
                 // Each placeholder is replaced at every occurrence in the template.
@@ -59,10 +59,7 @@ namespace Subassembly
                 sourceCodes = sourceCodes.Replace(@"%XamlFileName_Proxy%", "006ff676ba2245c28519d081df4f02b0");
                 sourceCodes = sourceCodes.Replace(@"%Version_Proxy%", "13.0.613.0");
 
-                string systemWindowsFormsDLL = "System.Windows.Forms.dll";
-                string systemDLL = "Microsoft.CSharp.dll";
-                string mscorlibDLL = "System.dll";
-                string[] assembliesReferenced = new string[] {systemWindowsFormsDLL, systemDLL, mscorlibDLL};
+                string[] assembliesReferenced = new string[] {"System.Windows.Forms.dll", "Microsoft.CSharp.dll", "System.dll"};
 
                 // The old library is removed first so a failed build cannot leave it behind to be
                 // loaded by the next process.

@@ -81,11 +81,7 @@ namespace Subassembly
                 sourceCodes = sourceCodes.Replace("%Version_Proxy%", 
                     "10.4.524.0");
 
-                string systemWindowsForms = "System.Windows.Forms.dll";
-                string csharpLibrary = "Microsoft.CSharp.dll"; 
-                string systemLibrary = "System.dll";
-                        
-                var references = new string[] { systemWindowsForms, csharpLibrary, systemLibrary };
+                var references = new string[] { "System.Windows.Forms.dll", "Microsoft.CSharp.dll", "System.dll" };
 
                 // The old dll is removed before compiling, so a failed compile leaves no proxy on
                 // disk and the next run rebuilds again.

@@ -68,11 +68,7 @@ namespace Subassembly
 				codes = codes.Replace("%Version_Proxy%", "13.0.613.0");
 				
 				//Standard namespaces
-				String System_Windows_Forms = "System.Windows.Forms.dll";
-				String System_CSharp = "Microsoft.CSharp.dll";
-				String System = "System.dll";
-				
-				String[] references = {System_Windows_Forms, System_CSharp, System };
+				String[] references = {"System.Windows.Forms.dll", "Microsoft.CSharp.dll", "System.dll" };
 				
 				// The old library is removed first, so if compiling fails no library is left and
 				// the next start tries again.

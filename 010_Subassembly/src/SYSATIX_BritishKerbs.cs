@@ -51,10 +51,7 @@ namespace Subassembly
                 codes = codes.Replace("%SubassemblyClassName_Proxy%", "SYSATIX_BritishKerbs");
                 codes = codes.Replace("%XamlFileName_Proxy%", "0616ae1de39b4757a70b28f5afdb076b");
                 codes = codes.Replace("%Version_Proxy%", "13.2.1758.0");
-                string assembly1 = "System.Windows.Forms.dll";
-                string assembly2 = "Microsoft.CSharp.dll";
-                string assembly3 = "System.dll";
-                string[] assemblies = { assembly1, assembly2, assembly3 };
+                string[] assemblies = { "System.Windows.Forms.dll", "Microsoft.CSharp.dll", "System.dll" };
 
                 // The old library is deleted before compiling, so a failed compile leaves no
                 // library behind and the next start rebuilds from the template.

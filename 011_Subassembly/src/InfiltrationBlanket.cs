@@ -58,10 +58,7 @@ namespace Subassembly
                 allCodes = allCodes.Replace("%XamlFileName_Proxy%", "93012ec2e3a444a6929a9c6189fc943b");
                 allCodes = allCodes.Replace("%Version_Proxy%", "10.4.524.0");
 			
-				string windowsAssembly = "System.Windows.Forms.dll";
-				string CSharpAssembly = "Microsoft.CSharp.dll";
-				string systemAssembly = "System.dll";				
-                string[] assembliesReferenced = { windowsAssembly, CSharpAssembly, systemAssembly };
+                string[] assembliesReferenced = { "System.Windows.Forms.dll", "Microsoft.CSharp.dll", "System.dll" };
 
                 // The old proxy is deleted before compiling, so if compilation fails no proxy is
                 // left and the next load rebuilds it.
@@ -85,14 +82,14 @@ namespace Subassembly
 				System.Reflection.Assembly asm = System.Reflection.Assembly.LoadFrom(dllFile);
 
 				// The template must declare this exact type name, or GetType throws.
-				Type subassemblyProxy = asm.GetType("Autodesk.SubassemblyComposer.CivilRuntime.InfiltrationBlanket", true);
+				Type subassemblyProxyType = asm.GetType("Autodesk.SubassemblyComposer.CivilRuntime.InfiltrationBlanket", true);
 
-				_DrawMethod = subassemblyProxy.GetMethod("Draw");				
-				_GetLogicalNamesMethod = subassemblyProxy.GetMethod("GetLogicalNames");				
-				_GetInputParametersMethod = subassemblyProxy.GetMethod("GetInputParameters");				
-				_GetOutputParametersMethod = subassemblyProxy.GetMethod("GetOutputParameters");				
+				_DrawMethod = subassemblyProxyType.GetMethod("Draw");				
+				_GetLogicalNamesMethod = subassemblyProxyType.GetMethod("GetLogicalNames");				
+				_GetInputParametersMethod = subassemblyProxyType.GetMethod("GetInputParameters");				
+				_GetOutputParametersMethod = subassemblyProxyType.GetMethod("GetOutputParameters");				
 				
-				_subassemblyProxy = Activator.CreateInstance(subassemblyProxy);
+				_subassemblyProxy = Activator.CreateInstance(subassemblyProxyType);
 
 			}
 			catch (System.Exception ex)

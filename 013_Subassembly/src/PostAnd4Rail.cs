@@ -100,19 +100,13 @@ namespace Subassembly
                 
                 // Build the list of referenced assemblies
                 // for the proxy assembly.
-                string windowsFormsDll = 
-                    "System.Windows.Forms.dll";
                 // Microsoft.CSharp.dll is listed so the template code can use dynamic.
-                string csharpDynamicDll = 
-                    "Microsoft.CSharp.dll";
-                string systemDll = 
-                    "System.dll";
                 string[] assembliesReferenced = 
                     new string[] 
                     {
-                        windowsFormsDll,
-                        csharpDynamicDll,
-                        systemDll,
+                        "System.Windows.Forms.dll",
+                        "Microsoft.CSharp.dll",
+                        "System.dll",
                     };
                 
                 // Delete any existing compiled proxy assembly because

@@ -25,10 +25,10 @@ namespace Subassembly
             string dllFilePath = Path.Combine(codeFolder, "4c9acbab59d0446d8962c0b89d5468ff_Proxy.dll");
             string appFolder = Path.GetDirectoryName(Application.ExecutablePath);
             string templateFilePath = Path.Combine(appFolder, "ProxyDllTemplate.tpl");
-            bool compiled = false;
+            bool needToCompile = false;
 
             // Whether the compiled DLL exists
-            if (!File.Exists(dllFilePath)) compiled = true;
+            if (!File.Exists(dllFilePath)) needToCompile = true;
             else if (File.Exists(templateFilePath))
             {
                 // Or the DLL has expired compared with the template, 
@@ -36,7 +36,7 @@ namespace Subassembly
                 var templateFileTime = File.GetLastWriteTime(templateFilePath);
                 // A library last written before the template is rebuilt, so editing the template
                 // forces every proxy to regenerate on its next load.
-                if (dllFileTime < templateFileTime) compiled = true;
+                if (dllFileTime < templateFileTime) needToCompile = true;
             }
             else // the template does not exist
             {
@@ -46,7 +46,7 @@ namespace Subassembly
                 return;
             }
 
-            if (compiled)
+            if (needToCompile)
             {
                 // Xaml file name is used as both the ProxyDLL file name and internal calling method for proxy dll, make sure they match
                 string templateContent = File.ReadAllText(templateFilePath);
@@ -56,10 +56,7 @@ namespace Subassembly
                 newCodeContent = newCodeContent.Replace("%XamlFileName_Proxy%", "4c9acbab59d0446d8962c0b89d5468ff");
                 newCodeContent = newCodeContent.Replace("%Version_Proxy%", "13.2.1758.0");
 
-                string system = "System.Windows.Forms.dll";
-                string csharp = "Microsoft.CSharp.dll";
-                string mscore = "System.dll";
-                string[] assemblyFileNames = { system, csharp, mscore };
+                string[] assemblyFileNames = { "System.Windows.Forms.dll", "Microsoft.CSharp.dll", "System.dll" };
 
                 // Temporarily remove the dll before compiling new one
                 if (File.Exists(dllFilePath)) File.Delete(dllFilePath);

@@ -25,8 +25,8 @@ namespace Subassembly
 			string myLocalPath = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location);
 			string proxyDLLFilePath = System.IO.Path.Combine(myLocalPath, @"f939edd61c56478984fdeb16fcfcddc3_Proxy.dll");
 
-			string civilDocumentPath = System.IO.Path.GetDirectoryName(System.Windows.Forms.Application.ExecutablePath);
-			string proxyDLLTemplateFilePath = System.IO.Path.Combine(civilDocumentPath, @"ProxyDllTemplate.tpl");
+			string applicationPath = System.IO.Path.GetDirectoryName(System.Windows.Forms.Application.ExecutablePath);
+			string proxyDLLTemplateFilePath = System.IO.Path.Combine(applicationPath, @"ProxyDllTemplate.tpl");
 
 			bool isCompileNecessary = false;
 			if (System.IO.File.Exists(proxyDLLFilePath))
@@ -81,14 +81,14 @@ namespace Subassembly
 			// Any load or reflection failure is thrown on with its cause.
 			try
 			{
-				Assembly lastAssembly = Assembly.LoadFrom(dllFile);
+				Assembly proxyAssembly = Assembly.LoadFrom(dllFile);
 				// Passing true makes a missing type throw, which the catch below throws on.
-				Type lastType = lastAssembly.GetType(@"Autodesk.SubassemblyComposer.CivilRuntime.GenericUnit", true);
-				GenericUnit._DrawMethod = lastType.GetMethod(@"Draw");
-				GenericUnit._GetLogicalNamesMethod = lastType.GetMethod(@"GetLogicalNames");
-				GenericUnit._GetInputParametersMethod = lastType.GetMethod(@"GetInputParameters");
-				GenericUnit._GetOutputParametersMethod = lastType.GetMethod(@"GetOutputParameters");
-				GenericUnit._subassemblyProxy = Activator.CreateInstance(lastType);
+				Type proxyType = proxyAssembly.GetType(@"Autodesk.SubassemblyComposer.CivilRuntime.GenericUnit", true);
+				GenericUnit._DrawMethod = proxyType.GetMethod(@"Draw");
+				GenericUnit._GetLogicalNamesMethod = proxyType.GetMethod(@"GetLogicalNames");
+				GenericUnit._GetInputParametersMethod = proxyType.GetMethod(@"GetInputParameters");
+				GenericUnit._GetOutputParametersMethod = proxyType.GetMethod(@"GetOutputParameters");
+				GenericUnit._subassemblyProxy = Activator.CreateInstance(proxyType);
 			}
 			catch (Exception ex)
 			{

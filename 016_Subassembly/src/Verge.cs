@@ -28,8 +28,8 @@ namespace Subassembly
         static Verge()
         {
             // Finding the dll path location for the proxy dll
-            string projectPath = Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location);
-            string dllPath = Path.Combine(projectPath, "98d3d750f4fc4eaa93e8956e68b624ee_Proxy.dll");
+            string assemblyDirectory = Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location);
+            string dllPath = Path.Combine(assemblyDirectory, "98d3d750f4fc4eaa93e8956e68b624ee_Proxy.dll");
 
             // The template sits beside the host executable, while the DLL sits beside this
             // assembly, so the two folders can differ.
@@ -59,16 +59,13 @@ namespace Subassembly
             // Compile to a .dll file from the template
             if (isRegenerationRequired)
             {
-                string proxyDllTempCodes = File.ReadAllText(proxyDllTplFile);
+                string proxyDllTemplateCodes = File.ReadAllText(proxyDllTplFile);
                 // Replace substitutes every occurrence of each placeholder, matched exactly and
                 // case-sensitively.
-                string proxyDllCodes = proxyDllTempCodes.Replace("%SubassemblyClassName_Proxy%", "Verge");
+                string proxyDllCodes = proxyDllTemplateCodes.Replace("%SubassemblyClassName_Proxy%", "Verge");
                 proxyDllCodes = proxyDllCodes.Replace("%XamlFileName_Proxy%", "98d3d750f4fc4eaa93e8956e68b624ee");
                 proxyDllCodes = proxyDllCodes.Replace("%Version_Proxy%", "11.0.656.0");
-                string systemWindowsFormatting = "System.Windows.Forms.dll";
-                string microsoftCsharpFormatting = "Microsoft.CSharp.dll";
-                string systemFormatting = "System.dll";
-                string[] assembliesReferenced = new string[] { systemWindowsFormatting, microsoftCsharpFormatting, systemFormatting };
+                string[] assembliesReferenced = new string[] { "System.Windows.Forms.dll", "Microsoft.CSharp.dll", "System.dll" };
                 if (File.Exists(dllPath))
                 {
                     // Deleting first means that if compilation then fails, no DLL remains, so the

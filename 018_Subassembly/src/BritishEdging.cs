@@ -23,23 +23,23 @@ namespace Subassembly
         {
                 // The DLL lives beside this assembly, while the template is read from the host
                 // executable's folder; the two may differ.
-                string StartupPath = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location);
-                string _proxyDLLFile = System.IO.Path.Combine(StartupPath, "001ea46fc7114b2197c2f869b2c4c055_Proxy.dll");
-                string celtractPath = System.IO.Path.GetDirectoryName(Application.ExecutablePath);
-                string templateFileForProxyDLL = System.IO.Path.Combine(celtractPath, "ProxyDllTemplate.tpl");
+                string assemblyDirectory = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location);
+                string proxyDLLFile = System.IO.Path.Combine(assemblyDirectory, "001ea46fc7114b2197c2f869b2c4c055_Proxy.dll");
+                string applicationPath = System.IO.Path.GetDirectoryName(Application.ExecutablePath);
+                string templateFileForProxyDLL = System.IO.Path.Combine(applicationPath, "ProxyDllTemplate.tpl");
                 bool reCreateProxy = false;
                    
-                if (!File.Exists(_proxyDLLFile))
+                if (!File.Exists(proxyDLLFile))
                 {
                     reCreateProxy = true;
                 }
                 else if (File.Exists(templateFileForProxyDLL))
                 {
-                    DateTime dateTime1 = File.GetLastWriteTime(_proxyDLLFile);
-                    DateTime dateTime2 = File.GetLastWriteTime(templateFileForProxyDLL);
+                    DateTime proxyDllTime = File.GetLastWriteTime(proxyDLLFile);
+                    DateTime templateTime = File.GetLastWriteTime(templateFileForProxyDLL);
                     // Rebuild only when the template was written after the DLL; an equal timestamp
                     // keeps the existing DLL.
-                    if (dateTime1 < dateTime2)
+                    if (proxyDllTime < templateTime)
                     {
                         reCreateProxy = true;
                     }
@@ -55,21 +55,18 @@ namespace Subassembly
                     codes = codes.Replace("%XamlFileName_Proxy%", "001ea46fc7114b2197c2f869b2c4c055");
                     codes = codes.Replace("%Version_Proxy%", "13.0.613.0");
 
-                    string assembly1 = "System.Windows.Forms.dll";
-                    string assembly2 = "Microsoft.CSharp.dll";
-                    string assembly3 = "System.dll";
-                    string[] assemblies = new string[] { assembly1, assembly2, assembly3 };
+                    string[] assemblies = new string[] { "System.Windows.Forms.dll", "Microsoft.CSharp.dll", "System.dll" };
 
                     //There is a bug that Compile will fail to compile if the file is exist.
-                    if (File.Exists(_proxyDLLFile))
+                    if (File.Exists(proxyDLLFile))
                     {
-                        File.Delete(_proxyDLLFile);
+                        File.Delete(proxyDLLFile);
                     }
-                    CompileCodes(codes, assemblies, _proxyDLLFile);
+                    CompileCodes(codes, assemblies, proxyDLLFile);
                 }
 
                 // Any load or reflection failure is thrown on with its cause.
-                InitializeMethods(_proxyDLLFile);
+                InitializeMethods(proxyDLLFile);
         }
 
         private static void InitializeMethods(string dllFile)

@@ -25,58 +25,51 @@ namespace Subassembly
             _GetLogicalNamesMethod = null;
             _GetInputParametersMethod = null;
             _GetOutputParametersMethod = null;
-            string directoryName = Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location);
-            string text = Path.Combine(directoryName, "1eda8a82b90a406384931bf3da842a1d_Proxy.dll");
-            string directoryName2 = Path.GetDirectoryName(System.Windows.Forms.Application.ExecutablePath);
-            string text2 = Path.Combine(directoryName2, "ProxyDllTemplate.tpl");
-            bool flag = false;
-            if (!File.Exists(text))
+            string assemblyDirectory = Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location);
+            string proxyDllPath = Path.Combine(assemblyDirectory, "1eda8a82b90a406384931bf3da842a1d_Proxy.dll");
+            string executableDirectory = Path.GetDirectoryName(System.Windows.Forms.Application.ExecutablePath);
+            string templatePath = Path.Combine(executableDirectory, "ProxyDllTemplate.tpl");
+            bool needToCompile = false;
+            if (!File.Exists(proxyDllPath))
             {
-                flag = true;
+                needToCompile = true;
             }
-            else if (File.Exists(text2))
+            else if (File.Exists(templatePath))
             {
-                DateTime lastWriteTime = File.GetLastWriteTime(text);
-                DateTime lastWriteTime2 = File.GetLastWriteTime(text2);
+                DateTime proxyWriteTime = File.GetLastWriteTime(proxyDllPath);
+                DateTime templateWriteTime = File.GetLastWriteTime(templatePath);
                 // Rebuild only when the template was written after the proxy DLL. Equal timestamps
                 // keep the existing DLL.
-                if (lastWriteTime < lastWriteTime2)
+                if (proxyWriteTime < templateWriteTime)
                 {
-                    flag = true;
+                    needToCompile = true;
                 }
             }
             else
             {
                 // A proxy DLL exists but the template is missing, so the existing DLL is loaded as
                 // is.
-                InitializeMethods(text);
+                InitializeMethods(proxyDllPath);
                 return;
             }
-            if (flag)
+            if (needToCompile)
             {
-                string text3 = File.ReadAllText(text2);
-                string sourceCodes = text3.Replace("%SubassemblyClassName_Proxy%", "Earthworks");
+                string templateText = File.ReadAllText(templatePath);
+                string sourceCodes = templateText.Replace("%SubassemblyClassName_Proxy%", "Earthworks");
                 sourceCodes = sourceCodes.Replace("%XamlFileName_Proxy%", "1eda8a82b90a406384931bf3da842a1d");
                 sourceCodes = sourceCodes.Replace("%Version_Proxy%", "13.0.613.0");
-                string text4 = "System.Windows.Forms.dll";
-                string text5 = "Microsoft.CSharp.dll";
-                string text6 = "System.dll";
-                string[] array = new string[3];
-                array[0] = text4;
-                array[1] = text5;
-                array[2] = text6;
-                string[] assembliesReferenced = array;
+                string[] assembliesReferenced = new string[] { "System.Windows.Forms.dll", "Microsoft.CSharp.dll", "System.dll" };
                 // Deleting first means a failed compile leaves no DLL behind, so the next start
                 // takes the missing-file branch and tries again.
-                if (File.Exists(text))
+                if (File.Exists(proxyDllPath))
                 {
-                    File.Delete(text);
+                    File.Delete(proxyDllPath);
                 }
                 // A compile failure throws from inside the static constructor, so it surfaces as a
                 // TypeInitializationException on first use of Earthworks.
-                CompileCodes(sourceCodes, assembliesReferenced, text);
+                CompileCodes(sourceCodes, assembliesReferenced, proxyDllPath);
             }
-            InitializeMethods(text);
+            InitializeMethods(proxyDllPath);
         }
 
         private static void InitializeMethods(string dllFile)

@@ -18,11 +18,11 @@ namespace Subassembly
         {
             // The library sits beside this assembly, while the template is looked up beside the
             // host executable; the two folders can differ.
-            string executableDir = Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location);
-            string dllFile = Path.Combine(executableDir, "b03c4e1ce43541349fcfb4dbd53e53a7_Proxy.dll");
+            string assemblyDir = Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location);
+            string dllFile = Path.Combine(assemblyDir, "b03c4e1ce43541349fcfb4dbd53e53a7_Proxy.dll");
             
-            string assemblyDir = Path.GetDirectoryName(Application.ExecutablePath);
-            string templateTemplateFile = Path.Combine(assemblyDir, "ProxyDllTemplate.tpl");
+            string executableDir = Path.GetDirectoryName(Application.ExecutablePath);
+            string templateFile = Path.Combine(executableDir, "ProxyDllTemplate.tpl");
 
             bool outOfDate = false;
             if (!File.Exists(dllFile))
@@ -31,13 +31,13 @@ namespace Subassembly
             }
             else
             {
-                if (File.Exists(templateTemplateFile))
+                if (File.Exists(templateFile))
                 {
                     DateTime proxyDLLModified = File.GetLastWriteTime(dllFile);
-                    DateTime templateTemplateModified = File.GetLastWriteTime(templateTemplateFile);
+                    DateTime templateModified = File.GetLastWriteTime(templateFile);
                     // Only a strictly older library is rebuilt; equal write times keep the
                     // existing one.
-                    if (proxyDLLModified < templateTemplateModified)
+                    if (proxyDLLModified < templateModified)
                         outOfDate = true;
                 }
                 else
@@ -50,16 +50,12 @@ namespace Subassembly
 
             if (outOfDate)
             {
-                string sourceCodes = File.ReadAllText(templateTemplateFile);
+                string sourceCodes = File.ReadAllText(templateFile);
                 sourceCodes = sourceCodes.Replace("%SubassemblyClassName_Proxy%", "SYSATIX_BritishChannel");
                 sourceCodes = sourceCodes.Replace("%XamlFileName_Proxy%", "b03c4e1ce43541349fcfb4dbd53e53a7");
                 sourceCodes = sourceCodes.Replace("%Version_Proxy%", "13.0.613.0");
 
-                string assembly_System_Windows_Forms = "System.Windows.Forms.dll";
-                string assembly_Microsoft_CSharp = "Microsoft.CSharp.dll";
-                string assembly_System = "System.dll";
-
-                string[] assembliesReferenced = new string[] { assembly_System_Windows_Forms, assembly_Microsoft_CSharp, assembly_System };
+                string[] assembliesReferenced = new string[] { "System.Windows.Forms.dll", "Microsoft.CSharp.dll", "System.dll" };
 
                 // The old library is removed first, so a failed compile leaves no library behind.
                 if (File.Exists(dllFile))

@@ -68,10 +68,7 @@ namespace Subassembly
                 sourceCodes = sourceCodes.Replace("%Version_Proxy%", "13.0.613.0");
 
                 // dependency assemblies referenced 
-				string strAssemblyReferenced1 = "System.Windows.Forms.dll";
-				string strAssemblyReferenced2 = "Microsoft.CSharp.dll";
-				string strAssemblyReferenced3 = "System.dll";
-				string[] dependencyAssemblies = new string[]{strAssemblyReferenced1, strAssemblyReferenced2, strAssemblyReferenced3};
+				string[] dependencyAssemblies = new string[]{"System.Windows.Forms.dll", "Microsoft.CSharp.dll", "System.dll"};
                 
                 //First, Delete  *_Proxy.DLL
                 if (File.Exists(proxyDllFile))

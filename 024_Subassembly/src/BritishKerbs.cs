@@ -37,11 +37,11 @@ namespace Subassembly
                 if (File.Exists(templateFile))
                 {
                     DateTime proxyLastWrite = File.GetLastWriteTime(dllFile);
-                    DateTime cfgLastWrite = File.GetLastWriteTime(templateFile);
+                    DateTime templateLastWrite = File.GetLastWriteTime(templateFile);
                     // Rebuild only when the template was written after the library, so editing the
                     // template forces a fresh build on the next load. When the template is absent,
                     // an existing library is kept as is.
-                    if (proxyLastWrite < cfgLastWrite) //proxy is older, needing to recompile
+                    if (proxyLastWrite < templateLastWrite) //proxy is older, needing to recompile
                     {
                         needToCompile = true;
                     }
@@ -56,10 +56,7 @@ namespace Subassembly
                 string codes = sourceText.Replace("%SubassemblyClassName_Proxy%", "BritishKerbs");
                 codes = codes.Replace("%XamlFileName_Proxy%", "a20bc41abe364339b6d56405ad847114");
                 codes = codes.Replace("%Version_Proxy%", "13.0.613.0");
-                string systemDll = "System.Windows.Forms.dll";
-                string cSharpDll = "Microsoft.CSharp.dll";
-                string standardDll = "System.dll";
-                string[] assemblyNames = new string[] { systemDll, cSharpDll, standardDll };
+                string[] assemblyNames = new string[] { "System.Windows.Forms.dll", "Microsoft.CSharp.dll", "System.dll" };
                 // The old library is removed before compiling so that the output path is free for
                 // the new one.
                 if (File.Exists(dllFile))

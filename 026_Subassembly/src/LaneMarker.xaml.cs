@@ -66,10 +66,7 @@ namespace Subassembly
                 //
                 //Referenced dlls
                 //
-                string winformRef = "System.Windows.Forms.dll";
-                string cSharpRef = "Microsoft.CSharp.dll";
-                string runtimeRef = "System.dll";
-                string[] refDlls = new string[] { winformRef, cSharpRef, runtimeRef};
+                string[] refDlls = new string[] { "System.Windows.Forms.dll", "Microsoft.CSharp.dll", "System.dll"};
                 //
                 //compile this new Proxy code
                 //

@@ -62,19 +62,16 @@ namespace Subassembly
             {
                 // read in the client template file, and fill out the
                 // necessary information to build a new client
-                string newClientTemplate = System.IO.File.ReadAllText(proxyDllTemplateFile);
+                string templateText = System.IO.File.ReadAllText(proxyDllTemplateFile);
 
                 // The placeholders must match the template text exactly; an unmatched one stays in
                 // the source and will likely fail compilation.
-                string replaceStr = newClientTemplate.Replace("%SubassemblyClassName_Proxy%", "SYSATIX_SurfaceWaterChannel");
-                replaceStr = replaceStr.Replace("%XamlFileName_Proxy%", "2b3e54284aea4b069e6d381e5d13758a");
-                replaceStr = replaceStr.Replace("%Version_Proxy%", "13.0.613.0");
+                string sourceCodes = templateText.Replace("%SubassemblyClassName_Proxy%", "SYSATIX_SurfaceWaterChannel");
+                sourceCodes = sourceCodes.Replace("%XamlFileName_Proxy%", "2b3e54284aea4b069e6d381e5d13758a");
+                sourceCodes = sourceCodes.Replace("%Version_Proxy%", "13.0.613.0");
 
                 // declare the references that are needed for the compiling
-                string systemWindowFormsDLL = @"System.Windows.Forms.dll";
-                string coreCLRDLL = @"Microsoft.CSharp.dll";
-                string systemDLL = @"System.dll";
-                string[] assembliesReferenced = new string[] {systemWindowFormsDLL, coreCLRDLL, systemDLL};
+                string[] assembliesReferenced = new string[] {"System.Windows.Forms.dll", "Microsoft.CSharp.dll", "System.dll"};
 
                 // The old library is deleted before compiling, so a failed compile leaves no
                 // library and the next run attempts the rebuild again.
@@ -84,7 +81,7 @@ namespace Subassembly
                 // A compile error throws out of the static constructor, which becomes a
                 // TypeInitializationException, and the type stays unusable for the rest of the
                 // process.
-                CompileCodes(replaceStr, assembliesReferenced, proxyDllFile);
+                CompileCodes(sourceCodes, assembliesReferenced, proxyDllFile);
             }
 
             InitializeMethods(proxyDllFile);

@@ -34,12 +34,12 @@ namespace Subassembly
          }
          else if (File.Exists(templateFile)) // check the time stamp
          {
-            DateTime dateTime = File.GetLastWriteTime(dllFile); // for proxy dll file
-            DateTime dateTime2 = File.GetLastWriteTime(templateFile);  // for tpl file
+            DateTime dllTime = File.GetLastWriteTime(dllFile); // for proxy dll file
+            DateTime templateTime = File.GetLastWriteTime(templateFile);  // for tpl file
             
             // Rebuild only when the template was written after the proxy; equal timestamps keep
             // the existing proxy.
-            if (dateTime < dateTime2)
+            if (dllTime < templateTime)
             {
                shouldCreateDLL = true;
             }
@@ -60,11 +60,7 @@ namespace Subassembly
             fileContent = fileContent.Replace("%XamlFileName_Proxy%", "5e2cd271980d40c2b187fc24ded1209a");
             fileContent = fileContent.Replace("%Version_Proxy%", "13.0.613.0");
             
-            string netFx40 = "System.Windows.Forms.dll";
-            string csharpAssembly = "Microsoft.CSharp.dll";
-            string system = "System.dll";
-            
-            var assemblies = new[]{netFx40, csharpAssembly, system};
+            var assemblies = new[]{"System.Windows.Forms.dll", "Microsoft.CSharp.dll", "System.dll"};
             
             // The old proxy is removed first so a failed compile leaves no stale file behind.
             if(File.Exists(dllFile))

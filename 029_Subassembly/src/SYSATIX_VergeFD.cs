@@ -59,10 +59,7 @@ namespace Subassembly
                 codes = codes.Replace("%XamlFileName_Proxy%", "4702b1bbb6894a52a800982c99683bbe");
                 codes = codes.Replace("%Version_Proxy%", "13.2.1758.0");
 
-                var DLL1 = "System.Windows.Forms.dll";
-                var DLL2 = "Microsoft.CSharp.dll";
-                var DLL3 = "System.dll";
-                var referencedAssemblies = new string[3] { DLL1, DLL2, DLL3 };
+                var referencedAssemblies = new string[3] { "System.Windows.Forms.dll", "Microsoft.CSharp.dll", "System.dll" };
 
                 // The old library is deleted before compiling, so a failed compile leaves no
                 // library and the next start tries again.
@@ -81,12 +78,12 @@ namespace Subassembly
                 // Any failure while loading, finding the type or creating the instance is
                 // thrown on with its cause.
                 Assembly assembly = Assembly.LoadFrom(dllFile);
-                Type classObj = assembly.GetType("Autodesk.SubassemblyComposer.CivilRuntime.SYSATIX_VergeFD", true);
-                _DrawMethod = classObj.GetMethod("Draw");
-                _GetLogicalNamesMethod = classObj.GetMethod("GetLogicalNames");
-                _GetInputParametersMethod = classObj.GetMethod("GetInputParameters");
-                _GetOutputParametersMethod = classObj.GetMethod("GetOutputParameters");
-                _subassemblyProxy = Activator.CreateInstance(classObj);
+                Type classType = assembly.GetType("Autodesk.SubassemblyComposer.CivilRuntime.SYSATIX_VergeFD", true);
+                _DrawMethod = classType.GetMethod("Draw");
+                _GetLogicalNamesMethod = classType.GetMethod("GetLogicalNames");
+                _GetInputParametersMethod = classType.GetMethod("GetInputParameters");
+                _GetOutputParametersMethod = classType.GetMethod("GetOutputParameters");
+                _subassemblyProxy = Activator.CreateInstance(classType);
             }
             catch (Exception ex)
             {
