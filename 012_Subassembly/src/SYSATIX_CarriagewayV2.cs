@@ -61,13 +61,9 @@ namespace Subassembly
 				string sourceCodes = tplString.Replace("%SubassemblyClassName_Proxy%", "SYSATIX_CarriagewayV2");
 				sourceCodes = sourceCodes.Replace("%XamlFileName_Proxy%", "6d9fb1563cbc4704a4822835b0606bc6");
 				sourceCodes = sourceCodes.Replace("%Version_Proxy%", "13.2.1758.0");
-				
-				string systemWinformDllName = "System.Windows.Forms.dll";
-				string microsoftCsharpDllName = "Microsoft.CSharp.dll";
-				string systemDllName = "System.dll";
 
 				// Compile code
-				string[] assembliesReferenced = new string[] { systemWinformDllName, microsoftCsharpDllName, systemDllName };
+				string[] assembliesReferenced = new string[] { "System.Windows.Forms.dll", "Microsoft.CSharp.dll", "System.dll" };
 				
 				// The old proxy is deleted before compiling, so a failed compile leaves no proxy
 				// and the next load compiles again.
@@ -86,17 +82,17 @@ namespace Subassembly
 			// Any load, lookup or construction failure is thrown on with its cause here.
 			try
 			{
-				// load the global context assembly
+				// load the proxy assembly
 				var assembly = Assembly.LoadFrom(dllFile);
 				// The proxy type name is fixed here, independent of the placeholders substituted
 				// into the template.
-				Type globalContextType = assembly.GetType("Autodesk.SubassemblyComposer.CivilRuntime.SYSATIX_CarriagewayV2", true);
-				_DrawMethod = globalContextType.GetMethod("Draw");
-				_GetLogicalNamesMethod = globalContextType.GetMethod("GetLogicalNames");
-				_GetInputParametersMethod = globalContextType.GetMethod("GetInputParameters");
-				_GetOutputParametersMethod = globalContextType.GetMethod("GetOutputParameters");
+				Type proxyType = assembly.GetType("Autodesk.SubassemblyComposer.CivilRuntime.SYSATIX_CarriagewayV2", true);
+				_DrawMethod = proxyType.GetMethod("Draw");
+				_GetLogicalNamesMethod = proxyType.GetMethod("GetLogicalNames");
+				_GetInputParametersMethod = proxyType.GetMethod("GetInputParameters");
+				_GetOutputParametersMethod = proxyType.GetMethod("GetOutputParameters");
 
-				_subassemblyProxy = Activator.CreateInstance(globalContextType);
+				_subassemblyProxy = Activator.CreateInstance(proxyType);
 			}
 			catch(Exception ex)
 			{
