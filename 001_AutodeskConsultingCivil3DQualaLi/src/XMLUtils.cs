@@ -4,7 +4,7 @@ using System;
 using System.IO;
 using System.Xml;
 using System.Xml.Serialization;
-using off = System.Windows.Forms;
+using WinForms = System.Windows.Forms;
 
 using System.Reflection;
 
@@ -52,11 +52,11 @@ namespace Autodesk.Consulting.Civil3D.QualaLin
                 }
             }
 
-            foreach (XMLSite cor in dwg.Sites)
+            foreach (XMLSite site in dwg.Sites)
             {
-                if (cor.FeatureLine == null)
+                if (site.FeatureLine == null)
                 {
-                    cor.FeatureLine = new List<string>();
+                    site.FeatureLine = new List<string>();
                 }
             }
 
@@ -92,9 +92,9 @@ namespace Autodesk.Consulting.Civil3D.QualaLin
         #endregion Create XML Files and Nodes
 
         #region Handle XML Files and Nodes
-        public static void UpdateXMLFileContents(off.ComboBox cmbCorridors, off.ComboBox cmbSites, DrawingExport dwg, AcApp.Document oDocument)
+        public static void UpdateXMLFileContents(WinForms.ComboBox cmbCorridors, WinForms.ComboBox cmbSites, DrawingExport dwg, AcApp.Document oDocument)
         {
-            var serializer2 = new XmlSerializer(typeof(List<DrawingExport>));
+            var serializer = new XmlSerializer(typeof(List<DrawingExport>));
 
             string propertyName = "DrawingName";
             string value = oDocument.Name;
@@ -107,7 +107,7 @@ namespace Autodesk.Consulting.Civil3D.QualaLin
 
             // Passing false overwrites the file, and the whole list of every drawing is written.
             StreamWriter sw = new StreamWriter(xmlFile, false);
-            serializer2.Serialize(sw, dwgs);
+            serializer.Serialize(sw, dwgs);
             sw.Close();
 
         }
