@@ -24,7 +24,7 @@ namespace C3DBritishSubassembly
 
                 // Returns the hit on the first segment in point order, which need not be the hit
                 // nearest the ray's origin.
-                Point2d[] ret = ((LinearEntity2d)r).IntersectWith((LinearEntity2d)ls);
+                Point2d[] ret = r.IntersectWith(ls);
                 if (ret != null && ret.Length > 0)
                 {
                     return ret[0];
@@ -48,7 +48,7 @@ namespace C3DBritishSubassembly
 
                 // Returns only the intersections with the first segment that is hit, not all of
                 // them.
-                Point2d[] ret = ((LinearEntity2d)ls).IntersectWith((LinearEntity2d)tarLine);
+                Point2d[] ret = ls.IntersectWith(tarLine);
                 if (ret != null && ret.Length > 0)
                 {
                     return ret;

@@ -89,12 +89,12 @@ namespace C3DBritishSubassembly
                 {
 		            case TypeCode.Double:
                         double newdouble = (Double)thisT;
-			            paramdatadouble.Add(_atcName, (double)newdouble);
+			            paramdatadouble.Add(_atcName, newdouble);
 			            break;
 
 		            case TypeCode.String:
                         string newString = (string)thisT;
-			            paramdatastring.Add(_atcName, (string)newString);
+			            paramdatastring.Add(_atcName, newString);
 			            break;
 
 		            case TypeCode.Int32:
