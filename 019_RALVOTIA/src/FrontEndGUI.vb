@@ -409,7 +409,7 @@ Public Class FrontEndGUI
         Finally
 
         pm.Stop()
-        CType(pm, System.IDisposable).Dispose()
+        pm.Dispose()
         End Try
 
         ' The form is hidden rather than closed, so its checkbox states remain if it is shown
@@ -428,7 +428,6 @@ Public Class FrontEndGUI
         Dim MainStyleList As New System.Collections.ArrayList
 
         Dim Sroot = civilDoc.Styles
-        Dim test3 = Sroot.GetType
         ListRoot(doc, Sroot, MainStyleList)
 
         For Each entry As StyleInfo In MainStyleList
@@ -455,7 +454,7 @@ Public Class FrontEndGUI
                 For Each objid As Object In stylecol
                     Dim clsstyle = CType(transac.GetObject(CType(objid, ObjectId), OpenMode.ForRead), StyleBase)
                     Dim ThisStyle As New StyleInfo
-                    ThisStyle.name = CType(clsstyle, Autodesk.Civil.DatabaseServices.DBObject).Name
+                    ThisStyle.name = clsstyle.Name
                     ThisStyle.type = clsstyle.GetType().ToString()
                     Dim myType As Type = clsstyle.GetType
                     Dim myPropInfo As Reflection.PropertyInfo() = myType.GetProperties _
