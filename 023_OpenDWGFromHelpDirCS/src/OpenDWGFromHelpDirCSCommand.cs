@@ -50,29 +50,29 @@ namespace OpenDWGFromHelpDirCS
             if (!fname.Equals(""))
             {
                 // Get system variable helpprefix
-                string obj = Application.GetSystemVariable("HELPPREFIX").ToString();
+                string helpFolder = Application.GetSystemVariable("HELPPREFIX").ToString();
 
                 // Get path from helpprefix
-                int LastBSlashIndex = obj.LastIndexOf('\\');
+                int LastBSlashIndex = helpFolder.LastIndexOf('\\');
                 // This keeps everything up to and including the last backslash. With no backslash,
                 // LastIndexOf gives -1 and Substring(0, 0) leaves an empty string.
-                obj = obj.Substring(0, LastBSlashIndex + 1);
+                helpFolder = helpFolder.Substring(0, LastBSlashIndex + 1);
 
                 // Create path of file
-                string filepath = obj + fname + ".dwg";
+                string filepath = helpFolder + fname + ".dwg";
 
                 // Open file
                 try
                 {
                     // A name like "..\..\x" would resolve outside the help folder, so it is
                     // refused before opening.
-                    if (!IsInsideFolder(obj, filepath))
+                    if (!IsInsideFolder(helpFolder, filepath))
                     {
                         Application.DocumentManager.MdiActiveDocument.Editor.WriteMessage("Hiba: nem megfelelõ fájlnév vagy nem létezõ fájl!\n");
                         return;
                     }
                     // The false argument opens the drawing for writing rather than read-only.
-                    Document doc = Autodesk.AutoCAD.ApplicationServices.DocumentCollectionExtension.Open(Application.DocumentManager, filepath, false);
+                    Document doc = Application.DocumentManager.Open(filepath, false);
                     // Open does not switch documents by itself, so the new drawing is made active
                     // here.
                     Application.DocumentManager.MdiActiveDocument = doc;
@@ -95,19 +95,19 @@ namespace OpenDWGFromHelpDirCS
             if (!fname.Equals(""))
             {
                  // Get system variable helpprefix
-                string obj = Application.GetSystemVariable("HELPPREFIX").ToString();
+                string helpFolder = Application.GetSystemVariable("HELPPREFIX").ToString();
                 
                 // Get path from helpprefix
-                int LastBSlashIndex = obj.LastIndexOf('\\');
-                obj = obj.Substring(0, LastBSlashIndex + 1);
+                int LastBSlashIndex = helpFolder.LastIndexOf('\\');
+                helpFolder = helpFolder.Substring(0, LastBSlashIndex + 1);
 
                 // Create path of file
-                string filepath = obj + fname;
+                string filepath = helpFolder + fname;
 
                 // Open file
                 try
                 {
-                    if (!IsInsideFolder(obj, filepath))
+                    if (!IsInsideFolder(helpFolder, filepath))
                     {
                         Application.DocumentManager.MdiActiveDocument.Editor.WriteMessage("Hiba: nem megfelelõ fájlnév vagy nem létezõ fájl!\n");
                         return;
