@@ -53,7 +53,7 @@ Public Class UC_FeaturLineReport
 
 #End Region
 
-    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BTN_CreateReport.Click
+    Private Sub BTN_CreateReport_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BTN_CreateReport.Click
         Try
             If TXT_ReportName.Text = "" Then
                 MsgBox("Filename for the report is Required !", vbCritical)

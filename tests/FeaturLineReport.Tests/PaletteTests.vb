@@ -72,7 +72,7 @@ Public Class PaletteTests
         Dim closer As New Timer With {.Interval = 200}
         AddHandler closer.Tick, Sub() System.Windows.Forms.Application.OpenForms.Cast(Of Form).ToList().ForEach(Sub(f) f.Close())
         closer.Start()
-        Raise("Button1_Click")
+        Raise("BTN_CreateReport_Click")
         closer.Stop()
         Return report
     End Function
